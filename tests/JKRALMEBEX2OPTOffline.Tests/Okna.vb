@@ -1,0 +1,96 @@
+''' <summary>
+''' Runs each test on one UI thread and answers the program's modal windows as a user does: a
+''' timer on that thread finds the window that the next answer fits and clicks for it.
+''' </summary>
+Public Module Okna
+    Private ReadOnly Kolejka As New Concurrent.BlockingCollection(Of Action)
+    Private ReadOnly Odpowiedzi As New Queue(Of Func(Of Form, Boolean))
+    Private WithEvents Zegar As Timer
+    ''' <summary>Texts of the messages that were answered, in order.</summary>
+    Public ReadOnly Komunikaty As New List(Of String)
+
+    Sub New()
+        Dim Watek As New Threading.Thread(Sub()
+                                              For Each Zadanie In Kolejka.GetConsumingEnumerable
+                                                  Zadanie()
+                                              Next
+                                          End Sub)
+        Watek.IsBackground = True
+        Watek.SetApartmentState(Threading.ApartmentState.STA)
+        Watek.Start()
+    End Sub
+
+    Public Sub NaWatkuUI(Test As Action)
+        Dim Blad As Exception = Nothing
+        Using Koniec As New Threading.ManualResetEventSlim
+            Kolejka.Add(Sub()
+                            Try
+                                Odpowiedzi.Clear()
+                                Komunikaty.Clear()
+                                If Zegar Is Nothing Then Zegar = New Timer With {.Interval = 100}
+                                Zegar.Start()
+                                Test()
+                                Assert.Empty(Odpowiedzi)
+                            Catch ex As Exception
+                                Blad = ex
+                            Finally
+                                Zegar.Stop()
+                                For Each f In Application.OpenForms.Cast(Of Form).ToList
+                                    If Not TypeOf f Is JK_Bibliotekax_4.JK_Progress Then f.Dispose()
+                                Next
+                                Koniec.Set()
+                            End Try
+                        End Sub)
+            Koniec.Wait()
+        End Using
+        If Blad IsNot Nothing Then Throw New Exception(Blad.Message, Blad)
+    End Sub
+
+    Public Sub Odpowiedz(Odpowiedz As Func(Of Form, Boolean))
+        Odpowiedzi.Enqueue(Odpowiedz)
+    End Sub
+
+    ''' <summary>A file dialog: the path typed into it and its accept button, or its cancel button.</summary>
+    Public Sub Odpowiedz_Plik(Sciezka As String)
+        Odpowiedz(Function(f)
+                      Dim Nazwa = Wszystkie(f).OfType(Of ComboBox).FirstOrDefault
+                      If Nazwa Is Nothing OrElse f.AcceptButton Is Nothing Then Return False
+                      If Sciezka Is Nothing Then
+                          Kliknij(CType(f.CancelButton, Button))
+                      Else
+                          Nazwa.Text = Sciezka
+                          Kliknij(CType(f.AcceptButton, Button))
+                      End If
+                      Return True
+                  End Function)
+    End Sub
+
+    ''' <summary>A message window: its text is kept in Komunikaty, and OK clicked.</summary>
+    Public Sub Odpowiedz_Komunikat()
+        Odpowiedz(Function(f)
+                      Dim Tekst = Wszystkie(f).FirstOrDefault(Function(c) c.Name = "Tekst")
+                      If Tekst Is Nothing Then Return False
+                      Komunikaty.Add(f.Text + ": " + Tekst.Text)
+                      Kliknij(CType(f.AcceptButton, Button))
+                      Return True
+                  End Function)
+    End Sub
+
+    Public Sub Kliknij(Przycisk As Button)
+        Przycisk.BeginInvoke(New Action(AddressOf Przycisk.PerformClick))
+    End Sub
+
+    Public Function Wszystkie(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(d) {d}.Concat(Wszystkie(d)))
+    End Function
+
+    Private Sub Zegar_Tick(sender As Object, e As EventArgs) Handles Zegar.Tick
+        If Odpowiedzi.Count = 0 Then Return
+        For Each f In Application.OpenForms.Cast(Of Form).Reverse.ToList
+            If f.Visible AndAlso f.Modal AndAlso Odpowiedzi.Peek()(f) Then
+                Odpowiedzi.Dequeue()
+                Return
+            End If
+        Next
+    End Sub
+End Module
