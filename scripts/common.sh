@@ -19,7 +19,7 @@ install_missing() {
 }
 
 build() {
-  dotnet build "$ROOT/tests/JKRALMEBEX2OPTOffline.Tests" -c Release -nologo -v q
+  dotnet build "$ROOT/tests/JKRALMEBEX2OPTOffline.Tests" -c Release -nologo -v q -clp:ErrorsOnly
 }
 
 start_database() {

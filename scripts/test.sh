@@ -8,7 +8,7 @@ start_database
 trap stop_database EXIT
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 export HOME="$WORK/home"
-mkdir -p "$HOME"
+rm -rf "$HOME" && mkdir -p "$HOME"
 status=0
 xvfb-run -a mono "$RUNNER" "$ROOT/tests/JKRALMEBEX2OPTOffline.Tests/bin/Release/net48/JKRALMEBEX2OPTOffline.Tests.dll" \
   -noshadow -parallel none -xml "$WORK/wyniki.xml" || status=$?

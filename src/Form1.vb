@@ -939,7 +939,7 @@ Public Class Form1
                                                 End If
                                             Else
                                                 If If(kontrahent.AKRONIM, "") <> "" Then
-                                                    JK_Kontrahenci.DodajKontrahentaJakGoNieMa_NIP(kontrahent, If(kontrahent.AKRONIM, ""))
+                                                    JK_Kontrahenci.DodajKontrahentaJakGoNieMa_AKRONIM(kontrahent, kontrahent.AKRONIM)
                                                 Else
                                                     If If(adres.NIP, "").Trim <> "" Then
                                                         JK_Kontrahenci.DodajKontrahentaJakGoNieMa_NIP(kontrahent, kontrahent.ADRESY(0).NIP)

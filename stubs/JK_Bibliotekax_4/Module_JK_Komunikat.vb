@@ -36,9 +36,6 @@ Public Module Module_JK_Komunikat
             OK.SetBounds(320, 122, 90, 28)
             Okno.AcceptButton = OK
             Okno.Controls.AddRange({Obraz, Etykieta, OK})
-            If Dzwiek Then
-                Media.SystemSounds.Hand.Play()
-            End If
             Return Okno.ShowDialog(Wlasciciel)
         End Using
     End Function

@@ -1,13 +1,14 @@
 ''' <summary>
 ''' Runs each test on one UI thread and answers the program's modal windows as a user does: a
-''' timer on that thread finds the window that the next answer fits and clicks for it.
+''' timer on that thread finds a window that a waiting answer fits and clicks for it.
 ''' </summary>
 Public Module Okna
     Private ReadOnly Kolejka As New Concurrent.BlockingCollection(Of Action)
-    Private ReadOnly Odpowiedzi As New Queue(Of Func(Of Form, Boolean))
+    Private ReadOnly Odpowiedzi As New List(Of Func(Of Form, Boolean))
     Private WithEvents Zegar As Timer
     ''' <summary>Texts of the messages that were answered, in order.</summary>
     Public ReadOnly Komunikaty As New List(Of String)
+    Private ReadOnly Czas As New Stopwatch
 
     Sub New()
         Dim Watek As New Threading.Thread(Sub()
@@ -28,6 +29,7 @@ Public Module Okna
                                 Odpowiedzi.Clear()
                                 Komunikaty.Clear()
                                 If Zegar Is Nothing Then Zegar = New Timer With {.Interval = 100}
+                                Czas.Restart()
                                 Zegar.Start()
                                 Test()
                                 Assert.Empty(Odpowiedzi)
@@ -47,13 +49,13 @@ Public Module Okna
     End Sub
 
     Public Sub Odpowiedz(Odpowiedz As Func(Of Form, Boolean))
-        Odpowiedzi.Enqueue(Odpowiedz)
+        Odpowiedzi.Add(Odpowiedz)
     End Sub
 
     ''' <summary>A file dialog: the path typed into it and its accept button, or its cancel button.</summary>
     Public Sub Odpowiedz_Plik(Sciezka As String)
         Odpowiedz(Function(f)
-                      Dim Nazwa = Wszystkie(f).OfType(Of ComboBox).FirstOrDefault
+                      Dim Nazwa = Wszystkie(f).OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
                       If Nazwa Is Nothing OrElse f.AcceptButton Is Nothing Then Return False
                       If Sciezka Is Nothing Then
                           Kliknij(CType(f.CancelButton, Button))
@@ -85,11 +87,17 @@ Public Module Okna
     End Function
 
     Private Sub Zegar_Tick(sender As Object, e As EventArgs) Handles Zegar.Tick
-        If Odpowiedzi.Count = 0 Then Return
-        For Each f In Application.OpenForms.Cast(Of Form).Reverse.ToList
-            If f.Visible AndAlso f.Modal AndAlso Odpowiedzi.Peek()(f) Then
-                Odpowiedzi.Dequeue()
-                Return
+        For Each f In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Visible AndAlso o.Modal).ToList
+            For Each Czeka In Odpowiedzi.ToList
+                If Czeka(f) Then
+                    Odpowiedzi.Remove(Czeka)
+                    Czas.Restart()
+                    Return
+                End If
+            Next
+            If Czas.Elapsed.TotalSeconds > 30 Then
+                Komunikaty.Add("Nie odpowiedziano: " + f.Text)
+                f.Close()
             End If
         Next
     End Sub
