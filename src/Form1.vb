@@ -237,9 +237,9 @@ Public Class Form1
                 Dok_str += "       <PODMIOT_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PODMIOT_NIP>" + vbCrLf
                 ' When the register has a blank name line, the contractor's name from its first
                 ' address is used instead.
-                Dok_str += "       <NAZWA1><![CDATA[" + IIf(vat.NAZWA1.Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA1, vat.NAZWA1) + "]]></NAZWA1>" + vbCrLf
-                Dok_str += "       <NAZWA2><![CDATA[" + IIf(vat.NAZWA2.Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA2, vat.NAZWA2) + "]]></NAZWA2>" + vbCrLf
-                Dok_str += "       <NAZWA3><![CDATA[" + IIf(vat.NAZWA3.Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA3, vat.NAZWA3) + "]]></NAZWA3>" + vbCrLf
+                Dok_str += "       <NAZWA1><![CDATA[" + IIf(If(vat.NAZWA1, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA1, vat.NAZWA1) + "]]></NAZWA1>" + vbCrLf
+                Dok_str += "       <NAZWA2><![CDATA[" + IIf(If(vat.NAZWA2, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA2, vat.NAZWA2) + "]]></NAZWA2>" + vbCrLf
+                Dok_str += "       <NAZWA3><![CDATA[" + IIf(If(vat.NAZWA3, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA3, vat.NAZWA3) + "]]></NAZWA3>" + vbCrLf
                 Dok_str += "       <NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></NIP>" + vbCrLf
                 Dim Kontrahent As _KONTRAHENT
                 ' An empty but non-null PODMIOT_NIP still goes to the NIP lookup. Only a null one
@@ -398,8 +398,8 @@ Public Class Form1
                     ' the form read from the file.
                     zapisy += "          <TYP>" + Forma_Platnosci_Ustalona + "</TYP>" + vbCrLf
                     zapisy += "          <KWOTA>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA>" + vbCrLf
-                    zapisy += "          <WALUTA><![CDATA[" + IIf(opis.WALUTA.Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA>" + vbCrLf
-                    zapisy += "          <WALUTA_DOK><![CDATA[" + IIf(opis.WALUTA.Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
+                    zapisy += "          <WALUTA><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA>" + vbCrLf
+                    zapisy += "          <WALUTA_DOK><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
                     zapisy += "          <KURS_WALUTY><![CDATA[" + "NBP" + "]]></KURS_WALUTY>" + vbCrLf
                     zapisy += "          <NOTOWANIE_WALUTY_ILE>1</NOTOWANIE_WALUTY_ILE>" + vbCrLf
                     zapisy += "          <NOTOWANIE_WALUTY_ZA_ILE>1</NOTOWANIE_WALUTY_ZA_ILE>" + vbCrLf
@@ -575,7 +575,7 @@ Public Class Form1
                 Else
                     Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
                 End If
-                Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
+                Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
                 If VatOdwrocony Then
                     Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
                 Else
@@ -586,7 +586,7 @@ Public Class Form1
                 ' correction is an inflow, the reverse of the sales rule.
                 Dok_str += "            <KIERUNEK>" + IIf(If(vat.KOREKTA, "").Trim = "", "rozchód", "przychód") + "</KIERUNEK>" + vbCrLf
                 Dok_str += "            <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
-                Dok_str += "      <WALUTA_DOK><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
+                Dok_str += "      <WALUTA_DOK><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
                 Dok_str += "            <PLATNOSC_TYP_PODMIOTU><![CDATA[kontrahent]]></PLATNOSC_TYP_PODMIOTU>" + vbCrLf
                 Dok_str += "            <PLATNOSC_PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT>" + vbCrLf
                 Dok_str += "            <PLATNOSC_PODMIOT_ID><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT_ID>" + vbCrLf
