@@ -11,7 +11,7 @@ export HOME="$WORK/home"
 rm -rf "$HOME" && mkdir -p "$HOME"
 status=0
 xvfb-run -a mono "$RUNNER" "$ROOT/tests/JKRALMEBEX2OPTOffline.Tests/bin/Release/net48/JKRALMEBEX2OPTOffline.Tests.dll" \
-  -noshadow -parallel none -xml "$WORK/wyniki.xml" || status=$?
+  -noshadow -noappdomain -parallel none -xml "$WORK/wyniki.xml" || status=$?
 python3 - "$WORK/wyniki.xml" <<'PY'
 import sys, xml.etree.ElementTree as ET
 a = ET.parse(sys.argv[1]).getroot().find("assembly")

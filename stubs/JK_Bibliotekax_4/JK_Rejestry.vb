@@ -1,12 +1,12 @@
 ' Stand-in for the maker's shared library JK_Bibliotekax_4: the per-user settings store, kept in
-' the current user's registry (under Mono, a folder in the user's home).
+' the current user's registry (under Mono, a folder in the user's home), one key a program.
 Imports Microsoft.Win32
 
 Public Module JK_Rejestry
     Private Function Klucz(Globalny As Boolean) As RegistryKey
         Dim Sciezka As String = "Software\JK_Bibliotekax_4"
         If Not Globalny Then
-            Sciezka += "\" + Application.ProductName
+            Sciezka += "\" + Reflection.Assembly.GetEntryAssembly.GetName.Name
         End If
         Return Registry.CurrentUser.CreateSubKey(Sciezka)
     End Function

@@ -105,14 +105,13 @@ Public Module Dane
         Return Siatka.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(Nazwa).Value).ToList
     End Function
 
-    ''' <summary>Sets a parameter in the settings store for the test, and back after it.</summary>
+    ''' <summary>Sets a parameter in the settings store for the test, and every parameter back to its default after it.</summary>
     Public Sub Z_Ustawieniem(Nazwa As String, Wartosc As String, Test As Action)
-        Dim Przed = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj(Nazwa, False)
         JK_Bibliotekax_4.JK_Rejestry.Rejestr_Zapisz(Nazwa, Wartosc, False)
         Try
             Test()
         Finally
-            JK_Bibliotekax_4.JK_Rejestry.Rejestr_Zapisz(Nazwa, Przed, False)
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\JK_Bibliotekax_4\" + Reflection.Assembly.GetEntryAssembly.GetName.Name, False)
         End Try
     End Sub
 End Module
