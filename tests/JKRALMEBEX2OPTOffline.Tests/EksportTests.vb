@@ -69,11 +69,11 @@ Public Class EksportTests
         NaWatkuUI(Sub()
                       Dim Okno = Otworz()
                       Wczytaj(Okno, Zapisz_Plik(Plik_Wzorcowy.ToString))
-                      Dim Przed = Directory.GetFiles(Path.GetTempPath).Length
+                      Dim Sciezka = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString + ".xml")
                       Odpowiedz_Komunikat()
-                      Odpowiedz_Plik(Nothing)
+                      Odpowiedz_Plik(Sciezka, Anuluj:=True)
                       Okno.Button_Zapisz.PerformClick()
-                      Assert.Equal(Przed, Directory.GetFiles(Path.GetTempPath).Length)
+                      Assert.False(File.Exists(Sciezka))
                       Assert.False(Okno.Button_Zapisz.Enabled)
                   End Sub)
     End Sub

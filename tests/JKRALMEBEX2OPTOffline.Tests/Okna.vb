@@ -52,17 +52,14 @@ Public Module Okna
         Odpowiedzi.Add(Odpowiedz)
     End Sub
 
-    ''' <summary>A file dialog: the path typed into it and its accept button, or its cancel button.</summary>
-    Public Sub Odpowiedz_Plik(Sciezka As String)
+    ''' <summary>A file dialog: the path typed into it, then its accept button, or its cancel button
+    ''' when Anuluj or there is no path.</summary>
+    Public Sub Odpowiedz_Plik(Sciezka As String, Optional Anuluj As Boolean = False)
         Odpowiedz(Function(f)
                       Dim Nazwa = Wszystkie(f).OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
                       If Nazwa Is Nothing OrElse f.AcceptButton Is Nothing Then Return False
-                      If Sciezka Is Nothing Then
-                          Kliknij(CType(f.CancelButton, Button))
-                      Else
-                          Nazwa.Text = Sciezka
-                          Kliknij(CType(f.AcceptButton, Button))
-                      End If
+                      Nazwa.Text = If(Sciezka, Nazwa.Text)
+                      Kliknij(CType(If(Anuluj OrElse Sciezka Is Nothing, f.CancelButton, f.AcceptButton), Button))
                       Return True
                   End Function)
     End Sub
