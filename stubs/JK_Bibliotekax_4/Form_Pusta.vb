@@ -86,12 +86,10 @@ Public Class Form_Opcje_Okno
 
     Private Sub Button_Zapisz_Click(sender As Object, e As EventArgs) Handles Button_Zapisz.Click
         DGV_Parametry.EndEdit()
-        For Each Parametr In JK_Module1.MyApp_Par_Dodatkowe
-            For Each Row As DataGridViewRow In DGV_Parametry.Rows
-                If Row.Cells(0).Value = Parametr.Nazwa Then
-                    JK_Rejestry.Rejestr_Zapisz(Parametr.Nazwa, If(Row.Cells(1).Value, "").ToString, Parametr.Globalny)
-                End If
-            Next
+        ' The rows were added in the order of MyApp_Par_Dodatkowe.
+        For i As Integer = 0 To JK_Module1.MyApp_Par_Dodatkowe.Count - 1
+            Dim Parametr = JK_Module1.MyApp_Par_Dodatkowe(i)
+            JK_Rejestry.Rejestr_Zapisz(Parametr.Nazwa, If(DGV_Parametry.Rows(i).Cells(1).Value, "").ToString, Parametr.Globalny)
         Next
         Close()
     End Sub
