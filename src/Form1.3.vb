@@ -203,13 +203,14 @@ Partial Public Class Form1
                 Plik_Rejestr += "       <NIP><![CDATA[" & rejestr.PODMIOT_NIP & "]]></NIP>" & vbNewLine
 
                 Dim Adres_Platnika As _KONTRAHENT
-                ' Only Nothing falls back to the akronim lookup, so an empty NIP still goes to the
-                ' NIP lookup. Hyphens and spaces are removed first, so 12-3 4 becomes 1234.
-                If Not IsNothing(rejestr.PODMIOT_NIP) Then
+                ' An empty NIP, or one that no loaded contractor has, falls back to the akronim
+                ' lookup. Hyphens and spaces are removed first, so 12-3 4 becomes 1234.
+                If String.Concat(rejestr.PODMIOT_NIP, "").Trim <> "" Then
                     Adres_Platnika = JK_Kontrahenci.OddajKontrahenta_NIP(rejestr.PODMIOT_NIP.Replace("-", "").Replace(" ", ""))
                 Else
                     Adres_Platnika = JK_Kontrahenci.OddajKontrahenta_AKRONIM(rejestr.PODMIOT)
                 End If
+                If IsNothing(Adres_Platnika.ADRESY) Then Adres_Platnika = JK_Kontrahenci.OddajKontrahenta_AKRONIM(rejestr.PODMIOT)
 
 
                 If String.Concat(Adres_Platnika.ADRESY(0).KRAJ, "") <> "" Then

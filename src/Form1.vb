@@ -242,13 +242,14 @@ Public Class Form1
                 Dok_str += "       <NAZWA3><![CDATA[" + IIf(If(vat.NAZWA3, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA3, vat.NAZWA3) + "]]></NAZWA3>" + vbCrLf
                 Dok_str += "       <NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></NIP>" + vbCrLf
                 Dim Kontrahent As _KONTRAHENT
-                ' An empty but non-null PODMIOT_NIP still goes to the NIP lookup. Only a null one
-                ' falls back to the akronim.
-                If Not IsNothing(vat.PODMIOT_NIP) Then
+                ' An empty PODMIOT_NIP, or one that no loaded contractor has, falls back to the
+                ' akronim.
+                If If(vat.PODMIOT_NIP, "").Trim <> "" Then
                     Kontrahent = JK_Kontrahenci.OddajKontrahenta_NIP(vat.PODMIOT_NIP.Replace("-", "").Replace(" ", ""))
                 Else
                     Kontrahent = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
                 End If
+                If IsNothing(Kontrahent.ADRESY) Then Kontrahent = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
 
                 If Not If(Kontrahent.ADRESY(0).KRAJ, "") = "" Then
                     Dok_str += "       <KRAJ><![CDATA[" + Kontrahent.ADRESY(0).KRAJ + "]]></KRAJ>" + vbCrLf

@@ -109,4 +109,11 @@ Public Class EksportTests
         Assert.Empty(Elementy(Dok, "RAPORTY_KB"))
         Assert.Empty(Elementy(Dok, "ROZLICZENIA"))
     End Sub
+
+    <Fact>
+    Public Sub Eksport_SaleWithEmptyOrUnknownNip_TakesTheAddressOfItsAkronim()
+        Dim Dok = Eksportuj(Plik({Sprzedaz("FS/1", "BETA", "", "2026-11-10", "przelew", "10", "2.30"),
+                                  Sprzedaz("FS/2", "BETA", "555-000-11-22", "2026-11-11", "przelew", "20", "4.60")}, {}))
+        Assert.Equal({"Polna", "Polna"}, Elementy(Dok, "REJESTR_SPRZEDAZY_VAT").Select(Function(r) Teksty(r, "ULICA").Single))
+    End Sub
 End Class
