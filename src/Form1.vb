@@ -72,602 +72,602 @@ Public Class Form1
         Dim numeratornr As Integer = 0
         Dim dok As String = ""
 
-        ' The header declares UTF-8, which must agree with the encoding of the writer that saves
-        ' the file.
-        dok += "<?xml version=""1.0"" encoding=""UTF-8""?>" + vbCrLf
-        dok += "<ROOT xmlns=""http://www.comarch.pl/cdn/optima/offline"">" + vbCrLf
+        Try
+            ' The header declares UTF-8, which must agree with the encoding of the writer that saves
+            ' the file.
+            dok += "<?xml version=""1.0"" encoding=""UTF-8""?>" + vbCrLf
+            dok += "<ROOT xmlns=""http://www.comarch.pl/cdn/optima/offline"">" + vbCrLf
 
-        dok += "<KONTRAHENCI>" + vbCrLf
-        ' Each section repeats version 2.00 and the database identifiers, all taken from the same
-        ' setting.
-        dok += "   <WERSJA>2.00</WERSJA>" + vbCrLf
-        ' Nadawca 
-        dok += "   <BAZA_ZRD_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_ZRD_ID>" + vbCrLf
-        ' Odbiorca 
-        dok += "   <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
-        ' Every loaded contractor is exported, even in the demo version, where only some documents
-        ' are exported.
-        For Each k As _KONTRAHENT In JK_Kontrahenci.Kontrahenci
-            Dim ADRES_0 As String = ""
-            ADRES_0 += "   <KONTRAHENT>" + vbCrLf
-            ' The akronim serves as the contractor's source id. Documents point to it through
-            ' PODMIOT, PLATNIK_ID and PODMIOT_ID.
-            ADRES_0 += "      <ID_ZRODLA><![CDATA[" + k.AKRONIM + "]]></ID_ZRODLA>" + vbCrLf
-            ADRES_0 += "      <AKRONIM><![CDATA[" + k.AKRONIM + "]]></AKRONIM>" + vbCrLf
-            ADRES_0 += "      <EKSPORT>" + "krajowy" + "</EKSPORT>" + vbCrLf
-            If Not If(k.FINALNY, "") = "" Then
-                ADRES_0 += "      <FINALNY>" + k.FINALNY + "</FINALNY>" + vbCrLf
-            End If
-            ' PLATNIK_VAT and EKSPORT are always fixed values here, whatever was read from the
-            ' file.
-            ADRES_0 += "      <PLATNIK_VAT>Nie</PLATNIK_VAT>" + vbCrLf
-            ADRES_0 += "      <FORMA_PLATNOSCI><![CDATA[" + k.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI>" + vbCrLf
-            If Not If(k.KRAJ_ISO, "") = "" Then
-                ADRES_0 += "      <KRAJ_ISO><![CDATA[" + k.KRAJ_ISO + "]]></KRAJ_ISO>" + vbCrLf
-            End If
-
-            ADRES_0 += "      <ADRESY>" + vbCrLf
-            ADRES_0 += "         <ADRES>" + vbCrLf
-            ' NAZWA1 is always written. The other address fields appear only when they are not
-            ' empty.
-            ADRES_0 += "            <NAZWA1><![CDATA[" + k.ADRESY(0).NAZWA1 + "]]></NAZWA1>" + vbCrLf
-            If Not If(k.ADRESY(0).NAZWA2, "") = "" Then
-                ADRES_0 += "            <NAZWA2><![CDATA[" + k.ADRESY(0).NAZWA2 + "]]></NAZWA2>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).NAZWA3, "") = "" Then
-                ADRES_0 += "            <NAZWA3><![CDATA[" + k.ADRESY(0).NAZWA3 + "]]></NAZWA3>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).KRAJ, "") = "" Then
-                ADRES_0 += "            <KRAJ><![CDATA[" + k.ADRESY(0).KRAJ + "]]></KRAJ>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).WOJEWODZTWO, "") = "" Then
-                ADRES_0 += "            <WOJEWODZTWO><![CDATA[" + k.ADRESY(0).WOJEWODZTWO + "]]></WOJEWODZTWO>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).ULICA, "") = "" Then
-                ADRES_0 += "            <ULICA><![CDATA[" + k.ADRESY(0).ULICA + "]]></ULICA>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).NR_DOMU, "") = "" Then
-                ADRES_0 += "            <NR_DOMU><![CDATA[" + k.ADRESY(0).NR_DOMU + "]]></NR_DOMU>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).NR_LOKALU, "") = "" Then
-                ADRES_0 += "            <NR_LOKALU><![CDATA[" + k.ADRESY(0).NR_LOKALU + "]]></NR_LOKALU>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).MIASTO, "") = "" Then
-                ADRES_0 += "            <MIASTO><![CDATA[" + k.ADRESY(0).MIASTO + "]]></MIASTO>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).KOD_POCZTOWY, "") = "" Then
-                ADRES_0 += "            <KOD_POCZTOWY><![CDATA[" + k.ADRESY(0).KOD_POCZTOWY + "]]></KOD_POCZTOWY>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).NIP_KRAJ, "") = "" Then
-                ADRES_0 += "            <NIP_KRAJ><![CDATA[" + k.ADRESY(0).NIP_KRAJ + "]]></NIP_KRAJ>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).NIP, "") = "" Then
-                ADRES_0 += "            <NIP><![CDATA[" + k.ADRESY(0).NIP + "]]></NIP>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).REGON, "") = "" Then
-                ADRES_0 += "            <REGON><![CDATA[" + k.ADRESY(0).REGON + "]]></REGON>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).PESEL, "") = "" Then
-                ADRES_0 += "            <PESEL><![CDATA[" + k.ADRESY(0).PESEL + "]]></PESEL>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).TELEFON1, "") = "" Then
-                ADRES_0 += "            <TELEFON1><![CDATA[" + k.ADRESY(0).TELEFON1 + "]]></TELEFON1>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).TELEFON2, "") = "" Then
-                ADRES_0 += "            <TELEFON2><![CDATA[" + k.ADRESY(0).TELEFON2 + "]]></TELEFON2>" + vbCrLf
-            End If
-            If Not If(k.ADRESY(0).DODATKOWE, "") = "" Then
-                ADRES_0 += "            <DODATKOWE><![CDATA[" + k.ADRESY(0).DODATKOWE + "]]></DODATKOWE>" + vbCrLf
-            End If
-            ADRES_0 += "         </ADRES>" + vbCrLf
-            ADRES_0 += "      </ADRESY>" + vbCrLf
-            ADRES_0 += "   </KONTRAHENT>" + vbCrLf
-            dok += ADRES_0
-        Next
-        dok += "</KONTRAHENCI>" + vbCrLf
-
-        ' The sales numbering starts at 0, so the first sales document is number 1.
-        numeratornr = 0
-
-        dok += "<REJESTRY_SPRZEDAZY_VAT>" + vbCrLf
-        dok += "    <WERSJA>2.00</WERSJA>" + vbCrLf
-        ' Nadawca 
-        dok += "   <BAZA_ZRD_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_ZRD_ID>" + vbCrLf
-        ' Odbiorca 
-        dok += "   <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
-        ' Both range ends start at today's date and are only widened by the documents.
-        Dim data_od As String = Format(Now, "yyyy-MM-dd")
-        Dim data_do As String = Format(Now, "yyyy-MM-dd")
-
-        Dim rozlicz As String = ""
-        Dim zapisy As String = ""
-
-
-        For Each vat As _RejestrVAT In JK_Rejestry.RejestryVAT
-            ' A new GUID per sales document links its FORMA_PLATNOSCI_ID to the
-            ' FORMA_PLATNOSCI_ID_PLAT of its single payment.
-            formaplatnosciid = Guid.NewGuid.ToString
-
-            If vat.Czy_Sprzedaz Then
-                numeratornr += 1
-                ' The demo cap counts sales documents. When the third one is reached, the loop
-                ' stops and numeratornr is reset to 0, so purchases start counting again from 1.
-                ' With only one sale, numeratornr is already 1 when the purchase loop starts, so
-                ' only one purchase passes before the cap.
-                If _Czy_Wersja_Demo And (numeratornr > 2) Then
-                    numeratornr = 0
-                    Exit For
+            dok += "<KONTRAHENCI>" + vbCrLf
+            ' Each section repeats version 2.00 and the database identifiers, all taken from the same
+            ' setting.
+            dok += "   <WERSJA>2.00</WERSJA>" + vbCrLf
+            ' Nadawca 
+            dok += "   <BAZA_ZRD_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_ZRD_ID>" + vbCrLf
+            ' Odbiorca 
+            dok += "   <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
+            ' Every loaded contractor is exported, even in the demo version, where only some documents
+            ' are exported.
+            For Each k As _KONTRAHENT In JK_Kontrahenci.Kontrahenci
+                Dim ADRES_0 As String = ""
+                ADRES_0 += "   <KONTRAHENT>" + vbCrLf
+                ' The akronim serves as the contractor's source id. Documents point to it through
+                ' PODMIOT, PLATNIK_ID and PODMIOT_ID.
+                ADRES_0 += "      <ID_ZRODLA><![CDATA[" + k.AKRONIM + "]]></ID_ZRODLA>" + vbCrLf
+                ADRES_0 += "      <AKRONIM><![CDATA[" + k.AKRONIM + "]]></AKRONIM>" + vbCrLf
+                ADRES_0 += "      <EKSPORT>" + "krajowy" + "</EKSPORT>" + vbCrLf
+                If Not If(k.FINALNY, "") = "" Then
+                    ADRES_0 += "      <FINALNY>" + k.FINALNY + "</FINALNY>" + vbCrLf
                 End If
-                Dim Dok_str As String = ""
-                Dok_str += "    <REJESTR_SPRZEDAZY_VAT>" + vbCrLf
-                ' ID_ZRODLA is the contractor akronim and the document number joined by "_". Two
-                ' documents from one contractor with the same number produce the same identifier.
-                Dok_str += "       <ID_ZRODLA><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA>" + vbCrLf
-                Dok_str += "       <MODUL>Handel</MODUL>" + vbCrLf
-                Dok_str += "       <TYP>Faktura sprzedaży</TYP>" + vbCrLf
-                Dok_str += "       <REJESTR><![CDATA[SPRZEDAŻ]]></REJESTR>" + vbCrLf
-                ' data_od and data_do are compared as yyyy-MM-dd strings. Text order equals date
-                ' order because every part is zero-padded. Both start at today, so the range
-                ' always covers today: an invoice from the 5th of last month moves data_od to that
-                ' day while data_do stays today.
-                data_od = IIf(data_od > Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_od)
-                data_do = IIf(data_do < Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_do)
-                Dok_str += "       <DATA_WYSTAWIENIA><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_WYSTAWIENIA>" + vbCrLf
-                Dok_str += "       <DATA_SPRZEDAZY><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_SPRZEDAZY>" + vbCrLf
-                ' For sales, both the tax-obligation and the deduction date are the issue date,
-                ' not the sale date.
-                Dok_str += "       <DATA_DATAOBOWIAZKUPODATKOWEGO><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DATAOBOWIAZKUPODATKOWEGO>" + vbCrLf
-                Dok_str += "       <DATA_DATAPRAWAODLICZENIA><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DATAPRAWAODLICZENIA>" + vbCrLf
-                Dok_str += "       <TERMIN><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN>" + vbCrLf
-                Dok_str += "       <NUMER><![CDATA[" + vat.NUMER + "]]></NUMER>" + vbCrLf
-                If Not If(vat.KOREKTA, "") = "" Then
-                    ' Inside this guard the value is "Nie" only when KOREKTA is whitespace,
-                    ' because the Trim makes it empty. Any other text gives "Tak".
-                    Dok_str += "       <KOREKTA>" + IIf(If(vat.KOREKTA, "").Trim <> "", "Tak", "Nie") + "</KOREKTA>" + vbCrLf
-                End If
-                If Not If(vat.KOREKTA, "") = "" Then
-                    Dok_str += "       <KOREKTA_NUMER><![CDATA[" + vat.KOREKTA + "]]></KOREKTA_NUMER>" + vbCrLf
-                End If
-                Dok_str += "       <EKSPORT>" + "krajowy" + "</EKSPORT>" + vbCrLf
-                If Not If(vat.FINALNY, "") = "" Then
-                    Dok_str += "       <FINALNY>" + vat.FINALNY + "</FINALNY>" + vbCrLf
-                End If
-                Dok_str += "       <TYP_PODMIOTU><![CDATA[kontrahent]]></TYP_PODMIOTU>" + vbCrLf
-                Dok_str += "       <PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PODMIOT>" + vbCrLf
-                Dok_str += "       <PODMIOT_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PODMIOT_NIP>" + vbCrLf
-                ' When the register has a blank name line, the contractor's name from its first
-                ' address is used instead.
-                Dok_str += "       <NAZWA1><![CDATA[" + IIf(If(vat.NAZWA1, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA1, vat.NAZWA1) + "]]></NAZWA1>" + vbCrLf
-                Dok_str += "       <NAZWA2><![CDATA[" + IIf(If(vat.NAZWA2, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA2, vat.NAZWA2) + "]]></NAZWA2>" + vbCrLf
-                Dok_str += "       <NAZWA3><![CDATA[" + IIf(If(vat.NAZWA3, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA3, vat.NAZWA3) + "]]></NAZWA3>" + vbCrLf
-                Dok_str += "       <NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></NIP>" + vbCrLf
-                Dim Kontrahent As _KONTRAHENT
-                ' An empty PODMIOT_NIP, or one that no loaded contractor has, falls back to the
-                ' akronim.
-                If If(vat.PODMIOT_NIP, "").Trim <> "" Then
-                    Kontrahent = JK_Kontrahenci.OddajKontrahenta_NIP(vat.PODMIOT_NIP.Replace("-", "").Replace(" ", ""))
-                Else
-                    Kontrahent = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
-                End If
-                If IsNothing(Kontrahent.ADRESY) Then Kontrahent = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
-
-                If Not If(Kontrahent.ADRESY(0).KRAJ, "") = "" Then
-                    Dok_str += "       <KRAJ><![CDATA[" + Kontrahent.ADRESY(0).KRAJ + "]]></KRAJ>" + vbCrLf
-                End If
-                If Not If(Kontrahent.ADRESY(0).ULICA, "") = "" Then
-                    Dok_str += "       <ULICA><![CDATA[" + Kontrahent.ADRESY(0).ULICA + "]]></ULICA>" + vbCrLf
-                End If
-                If Not If(Kontrahent.ADRESY(0).NR_DOMU, "") = "" Then
-                    Dok_str += "       <NR_DOMU><![CDATA[" + Kontrahent.ADRESY(0).NR_DOMU + "]]></NR_DOMU>" + vbCrLf
-                End If
-                If Not If(Kontrahent.ADRESY(0).NR_LOKALU, "") = "" Then
-                    Dok_str += "       <NR_LOKALU><![CDATA[" + Kontrahent.ADRESY(0).NR_LOKALU + "]]></NR_LOKALU>" + vbCrLf
-                End If
-                If Not If(Kontrahent.ADRESY(0).MIASTO, "") = "" Then
-                    Dok_str += "       <MIASTO><![CDATA[" + Kontrahent.ADRESY(0).MIASTO + "]]></MIASTO>" + vbCrLf
-                End If
-                If Not If(Kontrahent.ADRESY(0).KOD_POCZTOWY, "") = "" Then
-                    Dok_str += "       <KOD_POCZTOWY><![CDATA[" + Kontrahent.ADRESY(0).KOD_POCZTOWY + "]]></KOD_POCZTOWY>" + vbCrLf
-                End If
-                If Not If(Kontrahent.ADRESY(0).DODATKOWE, "") = "" Then
-                    Dok_str += "       <DODATKOWE><![CDATA[" + Kontrahent.ADRESY(0).DODATKOWE + "]]></DODATKOWE>" + vbCrLf
+                ' PLATNIK_VAT and EKSPORT are always fixed values here, whatever was read from the
+                ' file.
+                ADRES_0 += "      <PLATNIK_VAT>Nie</PLATNIK_VAT>" + vbCrLf
+                ADRES_0 += "      <FORMA_PLATNOSCI><![CDATA[" + k.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI>" + vbCrLf
+                If Not If(k.KRAJ_ISO, "") = "" Then
+                    ADRES_0 += "      <KRAJ_ISO><![CDATA[" + k.KRAJ_ISO + "]]></KRAJ_ISO>" + vbCrLf
                 End If
 
-                Dok_str += "       <TYP_PLATNIKA><![CDATA[kontrahent]]></TYP_PLATNIKA>" + vbCrLf
-                If Not If(vat.PODMIOT, "") = "" Then
-                    Dok_str += "       <PLATNIK><![CDATA[" + vat.PODMIOT + "]]></PLATNIK>" + vbCrLf
+                ADRES_0 += "      <ADRESY>" + vbCrLf
+                ADRES_0 += "         <ADRES>" + vbCrLf
+                ' NAZWA1 is always written. The other address fields appear only when they are not
+                ' empty.
+                ADRES_0 += "            <NAZWA1><![CDATA[" + k.ADRESY(0).NAZWA1 + "]]></NAZWA1>" + vbCrLf
+                If Not If(k.ADRESY(0).NAZWA2, "") = "" Then
+                    ADRES_0 += "            <NAZWA2><![CDATA[" + k.ADRESY(0).NAZWA2 + "]]></NAZWA2>" + vbCrLf
                 End If
-                If Not If(vat.PODMIOT, "") = "" Then
-                    Dok_str += "       <PLATNIK_ID><![CDATA[" + vat.PODMIOT + "]]></PLATNIK_ID>" + vbCrLf
+                If Not If(k.ADRESY(0).NAZWA3, "") = "" Then
+                    ADRES_0 += "            <NAZWA3><![CDATA[" + k.ADRESY(0).NAZWA3 + "]]></NAZWA3>" + vbCrLf
                 End If
-                If Not If(vat.PODMIOT_NIP, "") = "" Then
-                    Dok_str += "       <PLATNIK_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNIK_NIP>" + vbCrLf
+                If Not If(k.ADRESY(0).KRAJ, "") = "" Then
+                    ADRES_0 += "            <KRAJ><![CDATA[" + k.ADRESY(0).KRAJ + "]]></KRAJ>" + vbCrLf
                 End If
-                If Not If(vat.PESEL, "") = "" Then
-                    Dok_str += "       <PESEL><![CDATA[" + vat.PESEL + "]]></PESEL>" + vbCrLf
+                If Not If(k.ADRESY(0).WOJEWODZTWO, "") = "" Then
+                    ADRES_0 += "            <WOJEWODZTWO><![CDATA[" + k.ADRESY(0).WOJEWODZTWO + "]]></WOJEWODZTWO>" + vbCrLf
                 End If
-                Dok_str += "       <ROLNIK>" + "Nie" + "</ROLNIK>" + vbCrLf
-
-                If Not If(vat.OPIS, "") = "" Then
-                    Dok_str += "      <OPIS><![CDATA[" + vat.OPIS + "]]></OPIS>" + vbCrLf
+                If Not If(k.ADRESY(0).ULICA, "") = "" Then
+                    ADRES_0 += "            <ULICA><![CDATA[" + k.ADRESY(0).ULICA + "]]></ULICA>" + vbCrLf
                 End If
-                If Not If(vat.WALUTA, "") = "" Then
-                    ' The guard tests the raw value, so a null currency writes no element, while
-                    ' PLN writes an empty one.
-                    Dok_str += "      <WALUTA><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA>" + vbCrLf
+                If Not If(k.ADRESY(0).NR_DOMU, "") = "" Then
+                    ADRES_0 += "            <NR_DOMU><![CDATA[" + k.ADRESY(0).NR_DOMU + "]]></NR_DOMU>" + vbCrLf
                 End If
-                Dok_str += "      <FORMA_PLATNOSCI><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI>" + vbCrLf
-                Dok_str += "      <FORMA_PLATNOSCI_ID><![CDATA[" + formaplatnosciid + "]]></FORMA_PLATNOSCI_ID>" + vbCrLf
-                If Not If(CStr(vat.DATA_WYSTAWIENIA), "") = "" Then
-                    Dok_str += "      <DEKLARACJA_VAT7><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyyMM") + "]]></DEKLARACJA_VAT7>" + vbCrLf
+                If Not If(k.ADRESY(0).NR_LOKALU, "") = "" Then
+                    ADRES_0 += "            <NR_LOKALU><![CDATA[" + k.ADRESY(0).NR_LOKALU + "]]></NR_LOKALU>" + vbCrLf
                 End If
-
-                Dok_str += "      <DEKLARACJA_VATUE><![CDATA[" + "Nie" + "]]></DEKLARACJA_VATUE>" + vbCrLf
-                Dok_str += "      <KURS_WALUTY><![CDATA[" + "NBP" + "]]></KURS_WALUTY>" + vbCrLf
-                Dok_str += "      <NOTOWANIE_WALUTY_ILE>1</NOTOWANIE_WALUTY_ILE>" + vbCrLf
-                Dok_str += "      <NOTOWANIE_WALUTY_ZA_ILE>1</NOTOWANIE_WALUTY_ZA_ILE>" + vbCrLf
-                If Not If(CStr(vat.DATA_SPRZEDAZY), "") = "" Then
-                    Dok_str += "      <DATA_KURSU><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
+                If Not If(k.ADRESY(0).MIASTO, "") = "" Then
+                    ADRES_0 += "            <MIASTO><![CDATA[" + k.ADRESY(0).MIASTO + "]]></MIASTO>" + vbCrLf
                 End If
-
-                Dok_str += "      <KURS_DO_KSIEGOWANIA>" + "Nie" + "</KURS_DO_KSIEGOWANIA>" + vbCrLf
-
-                Dok_str += "      <KURS_WALUTY_2><![CDATA[" + "NBP" + "]]></KURS_WALUTY_2>" + vbCrLf
-                Dok_str += "      <NOTOWANIE_WALUTY_ILE_2>1</NOTOWANIE_WALUTY_ILE_2>" + vbCrLf
-                Dok_str += "      <NOTOWANIE_WALUTY_ZA_ILE_2>1</NOTOWANIE_WALUTY_ZA_ILE_2>" + vbCrLf
-                If Not If(CStr(vat.DATA_SPRZEDAZY), "") = "" Then
-                    Dok_str += "      <DATA_KURSU_2><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU_2>" + vbCrLf
+                If Not If(k.ADRESY(0).KOD_POCZTOWY, "") = "" Then
+                    ADRES_0 += "            <KOD_POCZTOWY><![CDATA[" + k.ADRESY(0).KOD_POCZTOWY + "]]></KOD_POCZTOWY>" + vbCrLf
                 End If
-                Dok_str += "      <PLATNOSC_VAT_W_PLN>Nie</PLATNOSC_VAT_W_PLN>" + vbCrLf
-                Dok_str += "      <AKCYZA_NA_WEGIEL>0</AKCYZA_NA_WEGIEL>" + vbCrLf
-                Dok_str += "      <POZYCJE>" + vbCrLf
-                For Each p As _PozycjaVAT In vat.PozycjeVAT
-
-                    Dim Pozycja As String = ""
-                    Pozycja += "         <POZYCJA>" + vbCrLf
-                    Pozycja += "            <STAWKA_VAT>" + CStr(p.STAWKA_VAT) + "</STAWKA_VAT>" + vbCrLf
-                    Pozycja += "            <STATUS_VAT>" + "opodatkowana" + "</STATUS_VAT>" + vbCrLf
-                    ' The current culture may format the number with a comma, and the output needs
-                    ' a dot, so commas are replaced. 1234,5 becomes "1234.5".
-                    Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
-                    Pozycja += "            <VAT>" + p.VAT.ToString.Replace(",", ".") + "</VAT>" + vbCrLf
-                    ' NETTO is written in place of NETTO_SYS when NETTO_SYS compares equal to an
-                    ' empty string.
-                    Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
-                    Pozycja += "            <VAT_SYS>" + IIf(p.VAT_SYS <> vbNullString, p.VAT_SYS.ToString.Replace(",", "."), p.VAT.ToString.Replace(",", ".")) + "</VAT_SYS>" + vbCrLf
-                    Pozycja += "            <RODZAJ_SPRZEDAZY>" + "Towary" + "</RODZAJ_SPRZEDAZY>" + vbCrLf
-                    Pozycja += "         </POZYCJA>" + vbCrLf
-                    Dok_str += Pozycja
-                Next
-
-                Dok_str += "      </POZYCJE>" + vbCrLf
-
-                Dok_str += "      <PLATNOSCI>" + vbCrLf
-                Dok_str += "         <PLATNOSC>" + vbCrLf
-                Dok_str += "            <ID_ZRODLA_PLAT><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA_PLAT>" + vbCrLf
-                Dok_str += "            <TERMIN_PLAT><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN_PLAT>" + vbCrLf
-                Dok_str += "            <FORMA_PLATNOSCI_PLAT><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI_PLAT>" + vbCrLf
-                Dok_str += "            <FORMA_PLATNOSCI_ID_PLAT><![CDATA[" + formaplatnosciid + "]]></FORMA_PLATNOSCI_ID_PLAT>" + vbCrLf
-                ' The amount is written as the absolute value of net plus VAT, and the sign is
-                ' carried by KIERUNEK. A correction of -100 net and -23 VAT gives 123 with
-                ' KIERUNEK rozchód.
-                Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
-                If Not If(vat.WALUTA, "") = "" Then
-                    Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
+                If Not If(k.ADRESY(0).NIP_KRAJ, "") = "" Then
+                    ADRES_0 += "            <NIP_KRAJ><![CDATA[" + k.ADRESY(0).NIP_KRAJ + "]]></NIP_KRAJ>" + vbCrLf
                 End If
-                Dok_str += "            <KURS_WALUTY_PLAT><![CDATA[" + "NBP" + "]]></KURS_WALUTY_PLAT>" + vbCrLf
-                Dok_str += "            <NOTOWANIE_WALUTY_ILE_PLAT>1</NOTOWANIE_WALUTY_ILE_PLAT>" + vbCrLf
-                Dok_str += "            <NOTOWANIE_WALUTY_ZA_ILE_PLAT>1</NOTOWANIE_WALUTY_ZA_ILE_PLAT>" + vbCrLf
-                Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
-                ' For sales, a correction is an outflow and anything else an inflow. Purchases at
-                ' the payment section use the opposite rule.
-                Dok_str += "            <KIERUNEK>" + IIf(If(vat.KOREKTA, "").Trim <> "", "rozchód", "przychód") + "</KIERUNEK>" + vbCrLf
-                Dok_str += "            <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
-                Dok_str += "            <KONTO><![CDATA[]]></KONTO>" + vbCrLf
-                Dok_str += "            <NIE_NALICZAJ_ODSETEK>Nie</NIE_NALICZAJ_ODSETEK>" + vbCrLf
-                Dok_str += "            <PRZELEW_SEPA>Nie</PRZELEW_SEPA>" + vbCrLf
-                Dok_str += "            <DATA_KURSU_PLAT><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_KURSU_PLAT>" + vbCrLf
-                If Not If(vat.WALUTA, "") = "" Then
-                    Dok_str += "      <WALUTA_DOK><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
+                If Not If(k.ADRESY(0).NIP, "") = "" Then
+                    ADRES_0 += "            <NIP><![CDATA[" + k.ADRESY(0).NIP + "]]></NIP>" + vbCrLf
                 End If
-                Dok_str += "            <PLATNOSC_TYP_PODMIOTU><![CDATA[kontrahent]]></PLATNOSC_TYP_PODMIOTU>" + vbCrLf
-                Dok_str += "            <PLATNOSC_PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT>" + vbCrLf
-                Dok_str += "            <PLATNOSC_PODMIOT_ID><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT_ID>" + vbCrLf
-                Dok_str += "            <PLATNOSC_PODMIOT_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNOSC_PODMIOT_NIP>" + vbCrLf
-                Dok_str += "            <PLAT_ELIXIR_O1><![CDATA[" + "Zapłata za " + vat.NUMER + "]]></PLAT_ELIXIR_O1>" + vbCrLf
-                Dok_str += "            <PLAT_ELIXIR_O2><![CDATA[" + "]]></PLAT_ELIXIR_O2>" + vbCrLf
-                Dok_str += "            <PLAT_ELIXIR_O3><![CDATA[" + "]]></PLAT_ELIXIR_O3>" + vbCrLf
-                Dok_str += "            <PLAT_ELIXIR_O4><![CDATA[" + "]]></PLAT_ELIXIR_O4>" + vbCrLf
-                Dok_str += "         </PLATNOSC>" + vbCrLf
-                Dim opis As _RejestrVAT = vat
-                ' Only sales documents whose payment form equals the configured Forma_Platnosci
-                ' exactly get a cash entry and a settlement. Forms read from REJESTRY_PAR are
-                ' uppercased at reading, but the setting is only trimmed, so for receipts the
-                ' setting must be entered in uppercase to match.
-                If vat.FORMA_PLATNOSCI = Forma_Platnosci Then
-
-
-                    zapisy += "        <ZAPIS_KB>" + vbCrLf
-                    zapisy += "          <ID_ZRODLA_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></ID_ZRODLA_ZAPISU>" + vbCrLf
-                    zapisy += "          <SYMBOL_DOKUMENTU_ZAPISU><![CDATA[" + "RVS" + "]]></SYMBOL_DOKUMENTU_ZAPISU>" + vbCrLf
-                    zapisy += "          <DATA_DOK><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOK>" + vbCrLf
-                    zapisy += "          <NUMER_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_ZAPISU>" + vbCrLf
-                    zapisy += "          <NUMERATOR_NUMER_NR_ZAPISU>" + CStr(numeratornr) + "</NUMERATOR_NUMER_NR_ZAPISU>" + vbCrLf
-                    zapisy += "          <NUMER_OBCY_ZAPISU><![CDATA[" + opis.NUMER + "]]></NUMER_OBCY_ZAPISU>" + vbCrLf
-                    zapisy += "          <LP>" + CStr(numeratornr) + "</LP>" + vbCrLf
-                    ' The cash entry type is the substituted payment form from the settings, not
-                    ' the form read from the file.
-                    zapisy += "          <TYP>" + Forma_Platnosci_Ustalona + "</TYP>" + vbCrLf
-                    zapisy += "          <KWOTA>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA>" + vbCrLf
-                    zapisy += "          <WALUTA><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA>" + vbCrLf
-                    zapisy += "          <WALUTA_DOK><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
-                    zapisy += "          <KURS_WALUTY><![CDATA[" + "NBP" + "]]></KURS_WALUTY>" + vbCrLf
-                    zapisy += "          <NOTOWANIE_WALUTY_ILE>1</NOTOWANIE_WALUTY_ILE>" + vbCrLf
-                    zapisy += "          <NOTOWANIE_WALUTY_ZA_ILE>1</NOTOWANIE_WALUTY_ZA_ILE>" + vbCrLf
-                    zapisy += "          <DATA_KURSU><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
-                    zapisy += "          <KWOTA_PLN>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN>" + vbCrLf
-                    zapisy += "          <KIERUNEK>" + "przychód" + "</KIERUNEK>" + vbCrLf
-                    zapisy += "          <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
-                    zapisy += "          <JEST_WYNAGRODZENIEM>" + "Nie" + "</JEST_WYNAGRODZENIEM>" + vbCrLf
-                    zapisy += "          <TYP_PODMIOTU><![CDATA[kontrahent]]></TYP_PODMIOTU>" + vbCrLf
-                    zapisy += "          <PODMIOT><![CDATA[" + opis.PODMIOT + "]]></PODMIOT>" + vbCrLf
-                    zapisy += "          <PODMIOT_ID><![CDATA[" + opis.PODMIOT + "]]></PODMIOT_ID>" + vbCrLf
-                    zapisy += "          <OPIS><![CDATA[" + vat.OPIS + "]]></OPIS>" + vbCrLf
-
-                    zapisy += "          <SPLIT_PAYMENT>" + "Nie" + "</SPLIT_PAYMENT>" + vbCrLf
-
-                    zapisy += "          <ZAPIS_VAT>" + "Nie" + "</ZAPIS_VAT>" + vbCrLf
-
-                    zapisy += "          <KWOTY_DODATKOWE/>" + vbCrLf
-                    zapisy += "        </ZAPIS_KB>" + vbCrLf
-
-                    rozlicz += "  <ROZLICZENIE>"
-                    ' Every settlement gets a fresh GUID as its source id. Running the export
-                    ' twice therefore gives different ids for the same data.
-                    rozlicz += "    <ID_ZRODLA>" + "<![CDATA[" + Guid.NewGuid.ToString + "]]></ID_ZRODLA>"
-                    rozlicz += "    <NUMER_LEWEGO_DOKUMENTU>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_LEWEGO_DOKUMENTU>"
-                    rozlicz += "    <ROWID_LEWEGO>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></ROWID_LEWEGO>"
-                    ' The right-hand document is identified as PODMIOT_NUMER, the same string as
-                    ' the sales document's ID_ZRODLA and ID_ZRODLA_PLAT. Changing the format in
-                    ' one place and not the others breaks the settlement link.
-                    rozlicz += "    <NUMER_PRAWEGO_DOKUMENTU>" + "<![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></NUMER_PRAWEGO_DOKUMENTU>"
-                    rozlicz += "    <ROWID_PRAWEGO>" + "<![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ROWID_PRAWEGO>"
-                    rozlicz += "    <DATA_DOKUMENTU><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOKUMENTU>"
-                    rozlicz += "    <TYP_LEWEGO_DOKUMENTU>" + "zapis" + "</TYP_LEWEGO_DOKUMENTU>"
-                    rozlicz += "    <TYP_PRAWEGO_DOKUMENTU>" + "zdarzenie" + "</TYP_PRAWEGO_DOKUMENTU>"
-                    rozlicz += "    <KWOTA>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA>"
-                    rozlicz += "  </ROZLICZENIE>"
-
+                If Not If(k.ADRESY(0).REGON, "") = "" Then
+                    ADRES_0 += "            <REGON><![CDATA[" + k.ADRESY(0).REGON + "]]></REGON>" + vbCrLf
                 End If
-                Dok_str += "      </PLATNOSCI>" + vbCrLf
-                Dok_str += "      <ATRYBUTY/>" + vbCrLf
-                Dok_str += "    </REJESTR_SPRZEDAZY_VAT>" + vbCrLf
-                dok += Dok_str
-            End If
+                If Not If(k.ADRESY(0).PESEL, "") = "" Then
+                    ADRES_0 += "            <PESEL><![CDATA[" + k.ADRESY(0).PESEL + "]]></PESEL>" + vbCrLf
+                End If
+                If Not If(k.ADRESY(0).TELEFON1, "") = "" Then
+                    ADRES_0 += "            <TELEFON1><![CDATA[" + k.ADRESY(0).TELEFON1 + "]]></TELEFON1>" + vbCrLf
+                End If
+                If Not If(k.ADRESY(0).TELEFON2, "") = "" Then
+                    ADRES_0 += "            <TELEFON2><![CDATA[" + k.ADRESY(0).TELEFON2 + "]]></TELEFON2>" + vbCrLf
+                End If
+                If Not If(k.ADRESY(0).DODATKOWE, "") = "" Then
+                    ADRES_0 += "            <DODATKOWE><![CDATA[" + k.ADRESY(0).DODATKOWE + "]]></DODATKOWE>" + vbCrLf
+                End If
+                ADRES_0 += "         </ADRES>" + vbCrLf
+                ADRES_0 += "      </ADRESY>" + vbCrLf
+                ADRES_0 += "   </KONTRAHENT>" + vbCrLf
+                dok += ADRES_0
+            Next
+            dok += "</KONTRAHENCI>" + vbCrLf
 
-        Next
-        dok += "  </REJESTRY_SPRZEDAZY_VAT>" + vbCrLf
+            ' The sales numbering starts at 0, so the first sales document is number 1.
+            numeratornr = 0
 
-        dok += "  <REJESTRY_ZAKUPU_VAT>" + vbCrLf
-        dok += "    <WERSJA>2.00</WERSJA>" + vbCrLf
-        ' Nadawca 
-        dok += "   <BAZA_ZRD_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_ZRD_ID>" + vbCrLf
-        ' Odbiorca 
-        dok += "   <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
-        For Each vat As _RejestrVAT In JK_Rejestry.RejestryVAT
-            If Not vat.Czy_Sprzedaz Then
-                numeratornr += 1
-                ' Outside the demo, numeratornr is not reset between the loops, so purchases
-                ' continue the count after the sales.
-                If _Czy_Wersja_Demo And (numeratornr > 2) Then
-                    numeratornr = 0
-                    Exit For
-                End If
-                Dim Dok_str As String = ""
-                Dok_str += "    <REJESTR_ZAKUPU_VAT>" + vbCrLf
-                Dok_str += "      <ID_ZRODLA><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA>" + vbCrLf
-                Dok_str += "      <MODUL>Handel</MODUL>" + vbCrLf
-                Dok_str += "      <TYP>Faktura zakupu</TYP>" + vbCrLf
-                Dok_str += "      <REJESTR><![CDATA[ZAKUP]]></REJESTR>" + vbCrLf
-                data_od = IIf(data_od > Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_od)
-                data_do = IIf(data_do < Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_do)
+            dok += "<REJESTRY_SPRZEDAZY_VAT>" + vbCrLf
+            dok += "    <WERSJA>2.00</WERSJA>" + vbCrLf
+            ' Nadawca 
+            dok += "   <BAZA_ZRD_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_ZRD_ID>" + vbCrLf
+            ' Odbiorca 
+            dok += "   <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
+            ' Both range ends start at today's date and are only widened by the documents.
+            Dim data_od As String = Format(Now, "yyyy-MM-dd")
+            Dim data_do As String = Format(Now, "yyyy-MM-dd")
 
-                Dok_str += "      <DATA_WYSTAWIENIA><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_WYSTAWIENIA>" + vbCrLf
-                Dok_str += "      <DATA_ZAKUPU><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_ZAKUPU>" + vbCrLf
-                Dok_str += "      <DATA_WPLYWU><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyy-MM-dd") + "]]></DATA_WPLYWU>" + vbCrLf
-                Dok_str += "      <TERMIN><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN>" + vbCrLf
-                ' For purchases, the tax-obligation date, the deduction date and the VAT-7 period
-                ' all follow the receipt date. For sales they follow the issue date.
-                Dok_str += "      <DATA_DATAOBOWIAZKUPODATKOWEGO><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyy-MM-dd") + "]]></DATA_DATAOBOWIAZKUPODATKOWEGO>" + vbCrLf
-                Dok_str += "      <DATA_DATAPRAWAODLICZENIA><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyy-MM-dd") + "]]></DATA_DATAPRAWAODLICZENIA>" + vbCrLf
-                Dok_str += "      <NUMER><![CDATA[" + vat.NUMER + "]]></NUMER>" + vbCrLf
-                If Not If(vat.KOREKTA, "") = "" Then
-                    Dok_str += "       <KOREKTA>" + IIf(If(vat.KOREKTA, "").Trim <> "", "Tak", "Nie") + "</KOREKTA>" + vbCrLf
-                End If
-                If Not If(vat.KOREKTA, "") = "" Then
-                    Dok_str += "       <KOREKTA_NUMER><![CDATA[" + vat.KOREKTA + "]]></KOREKTA_NUMER>" + vbCrLf
-                End If
-                Dok_str += "       <EKSPORT>" + "krajowy" + "</EKSPORT>" + vbCrLf
-                If Not If(vat.FINALNY, "") = "" Then
-                    Dok_str += "       <FINALNY>" + vat.FINALNY + "</FINALNY>" + vbCrLf
-                End If
-                Dok_str += "       <TYP_PODMIOTU><![CDATA[kontrahent]]></TYP_PODMIOTU>" + vbCrLf
-                Dok_str += "       <PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PODMIOT>" + vbCrLf
-                ' Purchases always take name and address from the contractor found by akronim.
-                ' Each element is written even when it is empty, unlike the optional elements of
-                ' sales.
-                Dim Kontrahent As _KONTRAHENT = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
-                Dok_str += "       <PODMIOT_NIP><![CDATA[" + vat.NIP + "]]></PODMIOT_NIP>" + vbCrLf
-                Dok_str += "       <NAZWA1><![CDATA[" + Kontrahent.ADRESY(0).NAZWA1 + "]]></NAZWA1>" + vbCrLf
-                Dok_str += "       <NAZWA2><![CDATA[" + Kontrahent.ADRESY(0).NAZWA2 + "]]></NAZWA2>" + vbCrLf
-                Dok_str += "       <NAZWA3><![CDATA[" + Kontrahent.ADRESY(0).NAZWA3 + "]]></NAZWA3>" + vbCrLf
-                Dok_str += "       <NIP><![CDATA[" + vat.NIP + "]]></NIP>" + vbCrLf
-                Dok_str += "       <KRAJ><![CDATA[" + Kontrahent.ADRESY(0).KRAJ + "]]></KRAJ>" + vbCrLf
-                Dok_str += "       <ULICA><![CDATA[" + Kontrahent.ADRESY(0).ULICA + "]]></ULICA>" + vbCrLf
-                Dok_str += "       <NR_DOMU><![CDATA[" + Kontrahent.ADRESY(0).NR_DOMU + "]]></NR_DOMU>" + vbCrLf
-                Dok_str += "       <NR_LOKALU><![CDATA[" + Kontrahent.ADRESY(0).NR_LOKALU + "]]></NR_LOKALU>" + vbCrLf
-                Dok_str += "       <MIASTO><![CDATA[" + Kontrahent.ADRESY(0).MIASTO + "]]></MIASTO>" + vbCrLf
-                Dok_str += "       <KOD_POCZTOWY><![CDATA[" + Kontrahent.ADRESY(0).KOD_POCZTOWY + "]]></KOD_POCZTOWY>" + vbCrLf
-                Dok_str += "       <DODATKOWE><![CDATA[" + Kontrahent.ADRESY(0).DODATKOWE + "]]></DODATKOWE>" + vbCrLf
-                Dok_str += "       <TYP_PLATNIKA><![CDATA[kontrahent]]></TYP_PLATNIKA>" + vbCrLf
-                Dok_str += "       <PLATNIK><![CDATA[" + vat.PODMIOT + "]]></PLATNIK>" + vbCrLf
-                Dok_str += "       <PLATNIK_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNIK_NIP>" + vbCrLf
-                If Not If(vat.PESEL, "") = "" Then
-                    Dok_str += "       <PESEL><![CDATA[" + vat.PESEL + "]]></PESEL>" + vbCrLf
-                End If
-
-                If Not If(vat.OPIS, "") = "" Then
-                    Dok_str += "      <OPIS><![CDATA[" + vat.OPIS + "]]></OPIS>" + vbCrLf
-                End If
-                If Not If(vat.WALUTA, "") = "" Then
-                    Dok_str += "      <WALUTA><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA>" + vbCrLf
-                End If
-                Dok_str += "      <FORMA_PLATNOSCI><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI>" + vbCrLf
-                ' The VAT-7 period is the receipt date as yyyyMM, so a document received in March
-                ' of a year gives yyyy03.
-                Dok_str += "      <DEKLARACJA_VAT7><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyyMM") + "]]></DEKLARACJA_VAT7>" + vbCrLf
+            Dim rozlicz As String = ""
+            Dim zapisy As String = ""
 
 
-                Dok_str += "      <DATA_KURSU><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
-                Dok_str += "      <DATA_KURSU_2><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU_2>" + vbCrLf
+            For Each vat As _RejestrVAT In JK_Rejestry.RejestryVAT
+                ' A new GUID per sales document links its FORMA_PLATNOSCI_ID to the
+                ' FORMA_PLATNOSCI_ID_PLAT of its single payment.
+                formaplatnosciid = Guid.NewGuid.ToString
 
-                Dok_str += "      <POZYCJE>" + vbCrLf
-                ' A single position marked "T" sets VatOdwrocony for the whole document. The
-                ' payment amount then becomes SumaNettoSYS alone, without the VAT of any other
-                ' position. For 1000 net and 230 VAT on a reverse-charge invoice, the payment is
-                ' 1000.
-                Dim VatOdwrocony As Boolean = False
-                For Each p As _PozycjaVAT In vat.PozycjeVAT
-                    Dim Pozycja As String = ""
-                    Pozycja += "         <POZYCJA>" + vbCrLf
-                    ' Reverse-charge positions are written with rate 0, status "nie podlega" and
-                    ' zero VAT. Their net amount is kept as read.
-                    If If(p.CZY_VAT_ODWROCONY, "").Trim.ToUpper = "T" Then
-                        VatOdwrocony = True
-                        Pozycja += "            <STAWKA_VAT>" + CStr(0) + "</STAWKA_VAT>" + vbCrLf
-                        Pozycja += "            <STATUS_VAT>" + "nie podlega" + "</STATUS_VAT>" + vbCrLf
-                        Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
-                        Pozycja += "            <VAT>" + CStr(0) + "</VAT>" + vbCrLf
-                        Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
-                        Pozycja += "            <VAT_SYS>" + CStr(0) + "</VAT_SYS>" + vbCrLf
-                        Pozycja += "            <RODZAJ_ZAKUPU>" + "Towary" + "</RODZAJ_ZAKUPU>" + vbCrLf
+                If vat.Czy_Sprzedaz Then
+                    numeratornr += 1
+                    ' The demo cap counts sales documents. When the third one is reached, the loop
+                    ' stops and numeratornr is reset to 0, so purchases start counting again from 1.
+                    ' With only one sale, numeratornr is already 1 when the purchase loop starts, so
+                    ' only one purchase passes before the cap.
+                    If _Czy_Wersja_Demo And (numeratornr > 2) Then
+                        numeratornr = 0
+                        Exit For
+                    End If
+                    Dim Dok_str As String = ""
+                    Dok_str += "    <REJESTR_SPRZEDAZY_VAT>" + vbCrLf
+                    ' ID_ZRODLA is the contractor akronim and the document number joined by "_". Two
+                    ' documents from one contractor with the same number produce the same identifier.
+                    Dok_str += "       <ID_ZRODLA><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA>" + vbCrLf
+                    Dok_str += "       <MODUL>Handel</MODUL>" + vbCrLf
+                    Dok_str += "       <TYP>Faktura sprzedaży</TYP>" + vbCrLf
+                    Dok_str += "       <REJESTR><![CDATA[SPRZEDAŻ]]></REJESTR>" + vbCrLf
+                    ' data_od and data_do are compared as yyyy-MM-dd strings. Text order equals date
+                    ' order because every part is zero-padded. Both start at today, so the range
+                    ' always covers today: an invoice from the 5th of last month moves data_od to that
+                    ' day while data_do stays today.
+                    data_od = IIf(data_od > Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_od)
+                    data_do = IIf(data_do < Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_do)
+                    Dok_str += "       <DATA_WYSTAWIENIA><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_WYSTAWIENIA>" + vbCrLf
+                    Dok_str += "       <DATA_SPRZEDAZY><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_SPRZEDAZY>" + vbCrLf
+                    ' For sales, both the tax-obligation and the deduction date are the issue date,
+                    ' not the sale date.
+                    Dok_str += "       <DATA_DATAOBOWIAZKUPODATKOWEGO><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DATAOBOWIAZKUPODATKOWEGO>" + vbCrLf
+                    Dok_str += "       <DATA_DATAPRAWAODLICZENIA><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DATAPRAWAODLICZENIA>" + vbCrLf
+                    Dok_str += "       <TERMIN><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN>" + vbCrLf
+                    Dok_str += "       <NUMER><![CDATA[" + vat.NUMER + "]]></NUMER>" + vbCrLf
+                    If Not If(vat.KOREKTA, "") = "" Then
+                        ' Inside this guard the value is "Nie" only when KOREKTA is whitespace,
+                        ' because the Trim makes it empty. Any other text gives "Tak".
+                        Dok_str += "       <KOREKTA>" + IIf(If(vat.KOREKTA, "").Trim <> "", "Tak", "Nie") + "</KOREKTA>" + vbCrLf
+                    End If
+                    If Not If(vat.KOREKTA, "") = "" Then
+                        Dok_str += "       <KOREKTA_NUMER><![CDATA[" + vat.KOREKTA + "]]></KOREKTA_NUMER>" + vbCrLf
+                    End If
+                    Dok_str += "       <EKSPORT>" + "krajowy" + "</EKSPORT>" + vbCrLf
+                    If Not If(vat.FINALNY, "") = "" Then
+                        Dok_str += "       <FINALNY>" + vat.FINALNY + "</FINALNY>" + vbCrLf
+                    End If
+                    Dok_str += "       <TYP_PODMIOTU><![CDATA[kontrahent]]></TYP_PODMIOTU>" + vbCrLf
+                    Dok_str += "       <PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PODMIOT>" + vbCrLf
+                    Dok_str += "       <PODMIOT_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PODMIOT_NIP>" + vbCrLf
+                    ' When the register has a blank name line, the contractor's name from its first
+                    ' address is used instead.
+                    Dok_str += "       <NAZWA1><![CDATA[" + IIf(If(vat.NAZWA1, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA1, vat.NAZWA1) + "]]></NAZWA1>" + vbCrLf
+                    Dok_str += "       <NAZWA2><![CDATA[" + IIf(If(vat.NAZWA2, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA2, vat.NAZWA2) + "]]></NAZWA2>" + vbCrLf
+                    Dok_str += "       <NAZWA3><![CDATA[" + IIf(If(vat.NAZWA3, "").Trim = "", JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT).ADRESY(0).NAZWA3, vat.NAZWA3) + "]]></NAZWA3>" + vbCrLf
+                    Dok_str += "       <NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></NIP>" + vbCrLf
+                    Dim Kontrahent As _KONTRAHENT
+                    ' An empty PODMIOT_NIP, or one that no loaded contractor has, falls back to the
+                    ' akronim.
+                    If If(vat.PODMIOT_NIP, "").Trim <> "" Then
+                        Kontrahent = JK_Kontrahenci.OddajKontrahenta_NIP(vat.PODMIOT_NIP.Replace("-", "").Replace(" ", ""))
                     Else
+                        Kontrahent = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
+                    End If
+                    If IsNothing(Kontrahent.ADRESY) Then Kontrahent = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
+
+                    If Not If(Kontrahent.ADRESY(0).KRAJ, "") = "" Then
+                        Dok_str += "       <KRAJ><![CDATA[" + Kontrahent.ADRESY(0).KRAJ + "]]></KRAJ>" + vbCrLf
+                    End If
+                    If Not If(Kontrahent.ADRESY(0).ULICA, "") = "" Then
+                        Dok_str += "       <ULICA><![CDATA[" + Kontrahent.ADRESY(0).ULICA + "]]></ULICA>" + vbCrLf
+                    End If
+                    If Not If(Kontrahent.ADRESY(0).NR_DOMU, "") = "" Then
+                        Dok_str += "       <NR_DOMU><![CDATA[" + Kontrahent.ADRESY(0).NR_DOMU + "]]></NR_DOMU>" + vbCrLf
+                    End If
+                    If Not If(Kontrahent.ADRESY(0).NR_LOKALU, "") = "" Then
+                        Dok_str += "       <NR_LOKALU><![CDATA[" + Kontrahent.ADRESY(0).NR_LOKALU + "]]></NR_LOKALU>" + vbCrLf
+                    End If
+                    If Not If(Kontrahent.ADRESY(0).MIASTO, "") = "" Then
+                        Dok_str += "       <MIASTO><![CDATA[" + Kontrahent.ADRESY(0).MIASTO + "]]></MIASTO>" + vbCrLf
+                    End If
+                    If Not If(Kontrahent.ADRESY(0).KOD_POCZTOWY, "") = "" Then
+                        Dok_str += "       <KOD_POCZTOWY><![CDATA[" + Kontrahent.ADRESY(0).KOD_POCZTOWY + "]]></KOD_POCZTOWY>" + vbCrLf
+                    End If
+                    If Not If(Kontrahent.ADRESY(0).DODATKOWE, "") = "" Then
+                        Dok_str += "       <DODATKOWE><![CDATA[" + Kontrahent.ADRESY(0).DODATKOWE + "]]></DODATKOWE>" + vbCrLf
+                    End If
+
+                    Dok_str += "       <TYP_PLATNIKA><![CDATA[kontrahent]]></TYP_PLATNIKA>" + vbCrLf
+                    If Not If(vat.PODMIOT, "") = "" Then
+                        Dok_str += "       <PLATNIK><![CDATA[" + vat.PODMIOT + "]]></PLATNIK>" + vbCrLf
+                    End If
+                    If Not If(vat.PODMIOT, "") = "" Then
+                        Dok_str += "       <PLATNIK_ID><![CDATA[" + vat.PODMIOT + "]]></PLATNIK_ID>" + vbCrLf
+                    End If
+                    If Not If(vat.PODMIOT_NIP, "") = "" Then
+                        Dok_str += "       <PLATNIK_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNIK_NIP>" + vbCrLf
+                    End If
+                    If Not If(vat.PESEL, "") = "" Then
+                        Dok_str += "       <PESEL><![CDATA[" + vat.PESEL + "]]></PESEL>" + vbCrLf
+                    End If
+                    Dok_str += "       <ROLNIK>" + "Nie" + "</ROLNIK>" + vbCrLf
+
+                    If Not If(vat.OPIS, "") = "" Then
+                        Dok_str += "      <OPIS><![CDATA[" + vat.OPIS + "]]></OPIS>" + vbCrLf
+                    End If
+                    If Not If(vat.WALUTA, "") = "" Then
+                        ' The guard tests the raw value, so a null currency writes no element, while
+                        ' PLN writes an empty one.
+                        Dok_str += "      <WALUTA><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA>" + vbCrLf
+                    End If
+                    Dok_str += "      <FORMA_PLATNOSCI><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI>" + vbCrLf
+                    Dok_str += "      <FORMA_PLATNOSCI_ID><![CDATA[" + formaplatnosciid + "]]></FORMA_PLATNOSCI_ID>" + vbCrLf
+                    If Not If(CStr(vat.DATA_WYSTAWIENIA), "") = "" Then
+                        Dok_str += "      <DEKLARACJA_VAT7><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyyMM") + "]]></DEKLARACJA_VAT7>" + vbCrLf
+                    End If
+
+                    Dok_str += "      <DEKLARACJA_VATUE><![CDATA[" + "Nie" + "]]></DEKLARACJA_VATUE>" + vbCrLf
+                    Dok_str += "      <KURS_WALUTY><![CDATA[" + "NBP" + "]]></KURS_WALUTY>" + vbCrLf
+                    Dok_str += "      <NOTOWANIE_WALUTY_ILE>1</NOTOWANIE_WALUTY_ILE>" + vbCrLf
+                    Dok_str += "      <NOTOWANIE_WALUTY_ZA_ILE>1</NOTOWANIE_WALUTY_ZA_ILE>" + vbCrLf
+                    If Not If(CStr(vat.DATA_SPRZEDAZY), "") = "" Then
+                        Dok_str += "      <DATA_KURSU><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
+                    End If
+
+                    Dok_str += "      <KURS_DO_KSIEGOWANIA>" + "Nie" + "</KURS_DO_KSIEGOWANIA>" + vbCrLf
+
+                    Dok_str += "      <KURS_WALUTY_2><![CDATA[" + "NBP" + "]]></KURS_WALUTY_2>" + vbCrLf
+                    Dok_str += "      <NOTOWANIE_WALUTY_ILE_2>1</NOTOWANIE_WALUTY_ILE_2>" + vbCrLf
+                    Dok_str += "      <NOTOWANIE_WALUTY_ZA_ILE_2>1</NOTOWANIE_WALUTY_ZA_ILE_2>" + vbCrLf
+                    If Not If(CStr(vat.DATA_SPRZEDAZY), "") = "" Then
+                        Dok_str += "      <DATA_KURSU_2><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU_2>" + vbCrLf
+                    End If
+                    Dok_str += "      <PLATNOSC_VAT_W_PLN>Nie</PLATNOSC_VAT_W_PLN>" + vbCrLf
+                    Dok_str += "      <AKCYZA_NA_WEGIEL>0</AKCYZA_NA_WEGIEL>" + vbCrLf
+                    Dok_str += "      <POZYCJE>" + vbCrLf
+                    For Each p As _PozycjaVAT In vat.PozycjeVAT
+
+                        Dim Pozycja As String = ""
+                        Pozycja += "         <POZYCJA>" + vbCrLf
                         Pozycja += "            <STAWKA_VAT>" + CStr(p.STAWKA_VAT) + "</STAWKA_VAT>" + vbCrLf
                         Pozycja += "            <STATUS_VAT>" + "opodatkowana" + "</STATUS_VAT>" + vbCrLf
+                        ' The current culture may format the number with a comma, and the output needs
+                        ' a dot, so commas are replaced. 1234,5 becomes "1234.5".
                         Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
                         Pozycja += "            <VAT>" + p.VAT.ToString.Replace(",", ".") + "</VAT>" + vbCrLf
+                        ' NETTO is written in place of NETTO_SYS when NETTO_SYS compares equal to an
+                        ' empty string.
                         Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
                         Pozycja += "            <VAT_SYS>" + IIf(p.VAT_SYS <> vbNullString, p.VAT_SYS.ToString.Replace(",", "."), p.VAT.ToString.Replace(",", ".")) + "</VAT_SYS>" + vbCrLf
-                        Pozycja += "            <RODZAJ_ZAKUPU>" + "Towary" + "</RODZAJ_ZAKUPU>" + vbCrLf
-                    End If
-                    Pozycja += "         </POZYCJA>" + vbCrLf
-                    Dok_str += Pozycja
-                Next
+                        Pozycja += "            <RODZAJ_SPRZEDAZY>" + "Towary" + "</RODZAJ_SPRZEDAZY>" + vbCrLf
+                        Pozycja += "         </POZYCJA>" + vbCrLf
+                        Dok_str += Pozycja
+                    Next
 
-                Dok_str += "      </POZYCJE>" + vbCrLf
+                    Dok_str += "      </POZYCJE>" + vbCrLf
 
-                Dok_str += "      <PLATNOSCI>" + vbCrLf
-                Dok_str += "         <PLATNOSC>" + vbCrLf
-                Dok_str += "            <ID_ZRODLA_PLAT><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA_PLAT>" + vbCrLf
-                Dok_str += "            <TERMIN_PLAT><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN_PLAT>" + vbCrLf
-                Dok_str += "            <FORMA_PLATNOSCI_PLAT><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI_PLAT>" + vbCrLf
-                If VatOdwrocony Then
-                    Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
-                Else
+                    Dok_str += "      <PLATNOSCI>" + vbCrLf
+                    Dok_str += "         <PLATNOSC>" + vbCrLf
+                    Dok_str += "            <ID_ZRODLA_PLAT><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA_PLAT>" + vbCrLf
+                    Dok_str += "            <TERMIN_PLAT><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN_PLAT>" + vbCrLf
+                    Dok_str += "            <FORMA_PLATNOSCI_PLAT><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI_PLAT>" + vbCrLf
+                    Dok_str += "            <FORMA_PLATNOSCI_ID_PLAT><![CDATA[" + formaplatnosciid + "]]></FORMA_PLATNOSCI_ID_PLAT>" + vbCrLf
+                    ' The amount is written as the absolute value of net plus VAT, and the sign is
+                    ' carried by KIERUNEK. A correction of -100 net and -23 VAT gives 123 with
+                    ' KIERUNEK rozchód.
                     Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
-                End If
-                Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
-                If VatOdwrocony Then
-                    Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
-                Else
+                    If Not If(vat.WALUTA, "") = "" Then
+                        Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
+                    End If
+                    Dok_str += "            <KURS_WALUTY_PLAT><![CDATA[" + "NBP" + "]]></KURS_WALUTY_PLAT>" + vbCrLf
+                    Dok_str += "            <NOTOWANIE_WALUTY_ILE_PLAT>1</NOTOWANIE_WALUTY_ILE_PLAT>" + vbCrLf
+                    Dok_str += "            <NOTOWANIE_WALUTY_ZA_ILE_PLAT>1</NOTOWANIE_WALUTY_ZA_ILE_PLAT>" + vbCrLf
                     Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
+                    ' For sales, a correction is an outflow and anything else an inflow. Purchases at
+                    ' the payment section use the opposite rule.
+                    Dok_str += "            <KIERUNEK>" + IIf(If(vat.KOREKTA, "").Trim <> "", "rozchód", "przychód") + "</KIERUNEK>" + vbCrLf
+                    Dok_str += "            <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
+                    Dok_str += "            <KONTO><![CDATA[]]></KONTO>" + vbCrLf
+                    Dok_str += "            <NIE_NALICZAJ_ODSETEK>Nie</NIE_NALICZAJ_ODSETEK>" + vbCrLf
+                    Dok_str += "            <PRZELEW_SEPA>Nie</PRZELEW_SEPA>" + vbCrLf
+                    Dok_str += "            <DATA_KURSU_PLAT><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_KURSU_PLAT>" + vbCrLf
+                    If Not If(vat.WALUTA, "") = "" Then
+                        Dok_str += "      <WALUTA_DOK><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
+                    End If
+                    Dok_str += "            <PLATNOSC_TYP_PODMIOTU><![CDATA[kontrahent]]></PLATNOSC_TYP_PODMIOTU>" + vbCrLf
+                    Dok_str += "            <PLATNOSC_PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT>" + vbCrLf
+                    Dok_str += "            <PLATNOSC_PODMIOT_ID><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT_ID>" + vbCrLf
+                    Dok_str += "            <PLATNOSC_PODMIOT_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNOSC_PODMIOT_NIP>" + vbCrLf
+                    Dok_str += "            <PLAT_ELIXIR_O1><![CDATA[" + "Zapłata za " + vat.NUMER + "]]></PLAT_ELIXIR_O1>" + vbCrLf
+                    Dok_str += "            <PLAT_ELIXIR_O2><![CDATA[" + "]]></PLAT_ELIXIR_O2>" + vbCrLf
+                    Dok_str += "            <PLAT_ELIXIR_O3><![CDATA[" + "]]></PLAT_ELIXIR_O3>" + vbCrLf
+                    Dok_str += "            <PLAT_ELIXIR_O4><![CDATA[" + "]]></PLAT_ELIXIR_O4>" + vbCrLf
+                    Dok_str += "         </PLATNOSC>" + vbCrLf
+                    Dim opis As _RejestrVAT = vat
+                    ' Only sales documents whose payment form equals the configured Forma_Platnosci
+                    ' exactly get a cash entry and a settlement. Forms read from REJESTRY_PAR are
+                    ' uppercased at reading, but the setting is only trimmed, so for receipts the
+                    ' setting must be entered in uppercase to match.
+                    If vat.FORMA_PLATNOSCI = Forma_Platnosci Then
+
+
+                        zapisy += "        <ZAPIS_KB>" + vbCrLf
+                        zapisy += "          <ID_ZRODLA_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></ID_ZRODLA_ZAPISU>" + vbCrLf
+                        zapisy += "          <SYMBOL_DOKUMENTU_ZAPISU><![CDATA[" + "RVS" + "]]></SYMBOL_DOKUMENTU_ZAPISU>" + vbCrLf
+                        zapisy += "          <DATA_DOK><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOK>" + vbCrLf
+                        zapisy += "          <NUMER_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_ZAPISU>" + vbCrLf
+                        zapisy += "          <NUMERATOR_NUMER_NR_ZAPISU>" + CStr(numeratornr) + "</NUMERATOR_NUMER_NR_ZAPISU>" + vbCrLf
+                        zapisy += "          <NUMER_OBCY_ZAPISU><![CDATA[" + opis.NUMER + "]]></NUMER_OBCY_ZAPISU>" + vbCrLf
+                        zapisy += "          <LP>" + CStr(numeratornr) + "</LP>" + vbCrLf
+                        ' The cash entry type is the substituted payment form from the settings, not
+                        ' the form read from the file.
+                        zapisy += "          <TYP>" + Forma_Platnosci_Ustalona + "</TYP>" + vbCrLf
+                        zapisy += "          <KWOTA>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA>" + vbCrLf
+                        zapisy += "          <WALUTA><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA>" + vbCrLf
+                        zapisy += "          <WALUTA_DOK><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
+                        zapisy += "          <KURS_WALUTY><![CDATA[" + "NBP" + "]]></KURS_WALUTY>" + vbCrLf
+                        zapisy += "          <NOTOWANIE_WALUTY_ILE>1</NOTOWANIE_WALUTY_ILE>" + vbCrLf
+                        zapisy += "          <NOTOWANIE_WALUTY_ZA_ILE>1</NOTOWANIE_WALUTY_ZA_ILE>" + vbCrLf
+                        zapisy += "          <DATA_KURSU><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
+                        zapisy += "          <KWOTA_PLN>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN>" + vbCrLf
+                        zapisy += "          <KIERUNEK>" + "przychód" + "</KIERUNEK>" + vbCrLf
+                        zapisy += "          <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
+                        zapisy += "          <JEST_WYNAGRODZENIEM>" + "Nie" + "</JEST_WYNAGRODZENIEM>" + vbCrLf
+                        zapisy += "          <TYP_PODMIOTU><![CDATA[kontrahent]]></TYP_PODMIOTU>" + vbCrLf
+                        zapisy += "          <PODMIOT><![CDATA[" + opis.PODMIOT + "]]></PODMIOT>" + vbCrLf
+                        zapisy += "          <PODMIOT_ID><![CDATA[" + opis.PODMIOT + "]]></PODMIOT_ID>" + vbCrLf
+                        zapisy += "          <OPIS><![CDATA[" + vat.OPIS + "]]></OPIS>" + vbCrLf
+
+                        zapisy += "          <SPLIT_PAYMENT>" + "Nie" + "</SPLIT_PAYMENT>" + vbCrLf
+
+                        zapisy += "          <ZAPIS_VAT>" + "Nie" + "</ZAPIS_VAT>" + vbCrLf
+
+                        zapisy += "          <KWOTY_DODATKOWE/>" + vbCrLf
+                        zapisy += "        </ZAPIS_KB>" + vbCrLf
+
+                        rozlicz += "  <ROZLICZENIE>"
+                        ' Every settlement gets a fresh GUID as its source id. Running the export
+                        ' twice therefore gives different ids for the same data.
+                        rozlicz += "    <ID_ZRODLA>" + "<![CDATA[" + Guid.NewGuid.ToString + "]]></ID_ZRODLA>"
+                        rozlicz += "    <NUMER_LEWEGO_DOKUMENTU>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_LEWEGO_DOKUMENTU>"
+                        rozlicz += "    <ROWID_LEWEGO>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></ROWID_LEWEGO>"
+                        ' The right-hand document is identified as PODMIOT_NUMER, the same string as
+                        ' the sales document's ID_ZRODLA and ID_ZRODLA_PLAT. Changing the format in
+                        ' one place and not the others breaks the settlement link.
+                        rozlicz += "    <NUMER_PRAWEGO_DOKUMENTU>" + "<![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></NUMER_PRAWEGO_DOKUMENTU>"
+                        rozlicz += "    <ROWID_PRAWEGO>" + "<![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ROWID_PRAWEGO>"
+                        rozlicz += "    <DATA_DOKUMENTU><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOKUMENTU>"
+                        rozlicz += "    <TYP_LEWEGO_DOKUMENTU>" + "zapis" + "</TYP_LEWEGO_DOKUMENTU>"
+                        rozlicz += "    <TYP_PRAWEGO_DOKUMENTU>" + "zdarzenie" + "</TYP_PRAWEGO_DOKUMENTU>"
+                        rozlicz += "    <KWOTA>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA>"
+                        rozlicz += "  </ROZLICZENIE>"
+
+                    End If
+                    Dok_str += "      </PLATNOSCI>" + vbCrLf
+                    Dok_str += "      <ATRYBUTY/>" + vbCrLf
+                    Dok_str += "    </REJESTR_SPRZEDAZY_VAT>" + vbCrLf
+                    dok += Dok_str
                 End If
 
-                ' For purchases, a document without a correction number is an outflow and a
-                ' correction is an inflow, the reverse of the sales rule.
-                Dok_str += "            <KIERUNEK>" + IIf(If(vat.KOREKTA, "").Trim = "", "rozchód", "przychód") + "</KIERUNEK>" + vbCrLf
-                Dok_str += "            <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
-                Dok_str += "      <WALUTA_DOK><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
-                Dok_str += "            <PLATNOSC_TYP_PODMIOTU><![CDATA[kontrahent]]></PLATNOSC_TYP_PODMIOTU>" + vbCrLf
-                Dok_str += "            <PLATNOSC_PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT>" + vbCrLf
-                Dok_str += "            <PLATNOSC_PODMIOT_ID><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT_ID>" + vbCrLf
-                Dok_str += "            <PLATNOSC_PODMIOT_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNOSC_PODMIOT_NIP>" + vbCrLf
-                Dok_str += "         </PLATNOSC>" + vbCrLf
-                Dok_str += "      </PLATNOSCI>" + vbCrLf
-                Dok_str += "      <ATRYBUTY/>" + vbCrLf
-                Dok_str += "    </REJESTR_ZAKUPU_VAT>" + vbCrLf
-                dok += Dok_str
+            Next
+            dok += "  </REJESTRY_SPRZEDAZY_VAT>" + vbCrLf
+
+            dok += "  <REJESTRY_ZAKUPU_VAT>" + vbCrLf
+            dok += "    <WERSJA>2.00</WERSJA>" + vbCrLf
+            ' Nadawca 
+            dok += "   <BAZA_ZRD_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_ZRD_ID>" + vbCrLf
+            ' Odbiorca 
+            dok += "   <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
+            For Each vat As _RejestrVAT In JK_Rejestry.RejestryVAT
+                If Not vat.Czy_Sprzedaz Then
+                    numeratornr += 1
+                    ' Outside the demo, numeratornr is not reset between the loops, so purchases
+                    ' continue the count after the sales.
+                    If _Czy_Wersja_Demo And (numeratornr > 2) Then
+                        numeratornr = 0
+                        Exit For
+                    End If
+                    Dim Dok_str As String = ""
+                    Dok_str += "    <REJESTR_ZAKUPU_VAT>" + vbCrLf
+                    Dok_str += "      <ID_ZRODLA><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA>" + vbCrLf
+                    Dok_str += "      <MODUL>Handel</MODUL>" + vbCrLf
+                    Dok_str += "      <TYP>Faktura zakupu</TYP>" + vbCrLf
+                    Dok_str += "      <REJESTR><![CDATA[ZAKUP]]></REJESTR>" + vbCrLf
+                    data_od = IIf(data_od > Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_od)
+                    data_do = IIf(data_do < Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd"), data_do)
+
+                    Dok_str += "      <DATA_WYSTAWIENIA><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_WYSTAWIENIA>" + vbCrLf
+                    Dok_str += "      <DATA_ZAKUPU><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_ZAKUPU>" + vbCrLf
+                    Dok_str += "      <DATA_WPLYWU><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyy-MM-dd") + "]]></DATA_WPLYWU>" + vbCrLf
+                    Dok_str += "      <TERMIN><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN>" + vbCrLf
+                    ' For purchases, the tax-obligation date, the deduction date and the VAT-7 period
+                    ' all follow the receipt date. For sales they follow the issue date.
+                    Dok_str += "      <DATA_DATAOBOWIAZKUPODATKOWEGO><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyy-MM-dd") + "]]></DATA_DATAOBOWIAZKUPODATKOWEGO>" + vbCrLf
+                    Dok_str += "      <DATA_DATAPRAWAODLICZENIA><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyy-MM-dd") + "]]></DATA_DATAPRAWAODLICZENIA>" + vbCrLf
+                    Dok_str += "      <NUMER><![CDATA[" + vat.NUMER + "]]></NUMER>" + vbCrLf
+                    If Not If(vat.KOREKTA, "") = "" Then
+                        Dok_str += "       <KOREKTA>" + IIf(If(vat.KOREKTA, "").Trim <> "", "Tak", "Nie") + "</KOREKTA>" + vbCrLf
+                    End If
+                    If Not If(vat.KOREKTA, "") = "" Then
+                        Dok_str += "       <KOREKTA_NUMER><![CDATA[" + vat.KOREKTA + "]]></KOREKTA_NUMER>" + vbCrLf
+                    End If
+                    Dok_str += "       <EKSPORT>" + "krajowy" + "</EKSPORT>" + vbCrLf
+                    If Not If(vat.FINALNY, "") = "" Then
+                        Dok_str += "       <FINALNY>" + vat.FINALNY + "</FINALNY>" + vbCrLf
+                    End If
+                    Dok_str += "       <TYP_PODMIOTU><![CDATA[kontrahent]]></TYP_PODMIOTU>" + vbCrLf
+                    Dok_str += "       <PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PODMIOT>" + vbCrLf
+                    ' Purchases always take name and address from the contractor found by akronim.
+                    ' Each element is written even when it is empty, unlike the optional elements of
+                    ' sales.
+                    Dim Kontrahent As _KONTRAHENT = JK_Kontrahenci.OddajKontrahenta_AKRONIM(vat.PODMIOT)
+                    Dok_str += "       <PODMIOT_NIP><![CDATA[" + vat.NIP + "]]></PODMIOT_NIP>" + vbCrLf
+                    Dok_str += "       <NAZWA1><![CDATA[" + Kontrahent.ADRESY(0).NAZWA1 + "]]></NAZWA1>" + vbCrLf
+                    Dok_str += "       <NAZWA2><![CDATA[" + Kontrahent.ADRESY(0).NAZWA2 + "]]></NAZWA2>" + vbCrLf
+                    Dok_str += "       <NAZWA3><![CDATA[" + Kontrahent.ADRESY(0).NAZWA3 + "]]></NAZWA3>" + vbCrLf
+                    Dok_str += "       <NIP><![CDATA[" + vat.NIP + "]]></NIP>" + vbCrLf
+                    Dok_str += "       <KRAJ><![CDATA[" + Kontrahent.ADRESY(0).KRAJ + "]]></KRAJ>" + vbCrLf
+                    Dok_str += "       <ULICA><![CDATA[" + Kontrahent.ADRESY(0).ULICA + "]]></ULICA>" + vbCrLf
+                    Dok_str += "       <NR_DOMU><![CDATA[" + Kontrahent.ADRESY(0).NR_DOMU + "]]></NR_DOMU>" + vbCrLf
+                    Dok_str += "       <NR_LOKALU><![CDATA[" + Kontrahent.ADRESY(0).NR_LOKALU + "]]></NR_LOKALU>" + vbCrLf
+                    Dok_str += "       <MIASTO><![CDATA[" + Kontrahent.ADRESY(0).MIASTO + "]]></MIASTO>" + vbCrLf
+                    Dok_str += "       <KOD_POCZTOWY><![CDATA[" + Kontrahent.ADRESY(0).KOD_POCZTOWY + "]]></KOD_POCZTOWY>" + vbCrLf
+                    Dok_str += "       <DODATKOWE><![CDATA[" + Kontrahent.ADRESY(0).DODATKOWE + "]]></DODATKOWE>" + vbCrLf
+                    Dok_str += "       <TYP_PLATNIKA><![CDATA[kontrahent]]></TYP_PLATNIKA>" + vbCrLf
+                    Dok_str += "       <PLATNIK><![CDATA[" + vat.PODMIOT + "]]></PLATNIK>" + vbCrLf
+                    Dok_str += "       <PLATNIK_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNIK_NIP>" + vbCrLf
+                    If Not If(vat.PESEL, "") = "" Then
+                        Dok_str += "       <PESEL><![CDATA[" + vat.PESEL + "]]></PESEL>" + vbCrLf
+                    End If
+
+                    If Not If(vat.OPIS, "") = "" Then
+                        Dok_str += "      <OPIS><![CDATA[" + vat.OPIS + "]]></OPIS>" + vbCrLf
+                    End If
+                    If Not If(vat.WALUTA, "") = "" Then
+                        Dok_str += "      <WALUTA><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA>" + vbCrLf
+                    End If
+                    Dok_str += "      <FORMA_PLATNOSCI><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI>" + vbCrLf
+                    ' The VAT-7 period is the receipt date as yyyyMM, so a document received in March
+                    ' of a year gives yyyy03.
+                    Dok_str += "      <DEKLARACJA_VAT7><![CDATA[" + Format(vat.DATA_WPLYWU, "yyyyMM") + "]]></DEKLARACJA_VAT7>" + vbCrLf
+
+
+                    Dok_str += "      <DATA_KURSU><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
+                    Dok_str += "      <DATA_KURSU_2><![CDATA[" + Format(vat.DATA_SPRZEDAZY, "yyyy-MM-dd") + "]]></DATA_KURSU_2>" + vbCrLf
+
+                    Dok_str += "      <POZYCJE>" + vbCrLf
+                    ' A single position marked "T" sets VatOdwrocony for the whole document. The
+                    ' payment amount then becomes SumaNettoSYS alone, without the VAT of any other
+                    ' position. For 1000 net and 230 VAT on a reverse-charge invoice, the payment is
+                    ' 1000.
+                    Dim VatOdwrocony As Boolean = False
+                    For Each p As _PozycjaVAT In vat.PozycjeVAT
+                        Dim Pozycja As String = ""
+                        Pozycja += "         <POZYCJA>" + vbCrLf
+                        ' Reverse-charge positions are written with rate 0, status "nie podlega" and
+                        ' zero VAT. Their net amount is kept as read.
+                        If If(p.CZY_VAT_ODWROCONY, "").Trim.ToUpper = "T" Then
+                            VatOdwrocony = True
+                            Pozycja += "            <STAWKA_VAT>" + CStr(0) + "</STAWKA_VAT>" + vbCrLf
+                            Pozycja += "            <STATUS_VAT>" + "nie podlega" + "</STATUS_VAT>" + vbCrLf
+                            Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
+                            Pozycja += "            <VAT>" + CStr(0) + "</VAT>" + vbCrLf
+                            Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
+                            Pozycja += "            <VAT_SYS>" + CStr(0) + "</VAT_SYS>" + vbCrLf
+                            Pozycja += "            <RODZAJ_ZAKUPU>" + "Towary" + "</RODZAJ_ZAKUPU>" + vbCrLf
+                        Else
+                            Pozycja += "            <STAWKA_VAT>" + CStr(p.STAWKA_VAT) + "</STAWKA_VAT>" + vbCrLf
+                            Pozycja += "            <STATUS_VAT>" + "opodatkowana" + "</STATUS_VAT>" + vbCrLf
+                            Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
+                            Pozycja += "            <VAT>" + p.VAT.ToString.Replace(",", ".") + "</VAT>" + vbCrLf
+                            Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
+                            Pozycja += "            <VAT_SYS>" + IIf(p.VAT_SYS <> vbNullString, p.VAT_SYS.ToString.Replace(",", "."), p.VAT.ToString.Replace(",", ".")) + "</VAT_SYS>" + vbCrLf
+                            Pozycja += "            <RODZAJ_ZAKUPU>" + "Towary" + "</RODZAJ_ZAKUPU>" + vbCrLf
+                        End If
+                        Pozycja += "         </POZYCJA>" + vbCrLf
+                        Dok_str += Pozycja
+                    Next
+
+                    Dok_str += "      </POZYCJE>" + vbCrLf
+
+                    Dok_str += "      <PLATNOSCI>" + vbCrLf
+                    Dok_str += "         <PLATNOSC>" + vbCrLf
+                    Dok_str += "            <ID_ZRODLA_PLAT><![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ID_ZRODLA_PLAT>" + vbCrLf
+                    Dok_str += "            <TERMIN_PLAT><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN_PLAT>" + vbCrLf
+                    Dok_str += "            <FORMA_PLATNOSCI_PLAT><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI_PLAT>" + vbCrLf
+                    If VatOdwrocony Then
+                        Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
+                    Else
+                        Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
+                    End If
+                    Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
+                    If VatOdwrocony Then
+                        Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
+                    Else
+                        Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
+                    End If
+
+                    ' For purchases, a document without a correction number is an outflow and a
+                    ' correction is an inflow, the reverse of the sales rule.
+                    Dok_str += "            <KIERUNEK>" + IIf(If(vat.KOREKTA, "").Trim = "", "rozchód", "przychód") + "</KIERUNEK>" + vbCrLf
+                    Dok_str += "            <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
+                    Dok_str += "      <WALUTA_DOK><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
+                    Dok_str += "            <PLATNOSC_TYP_PODMIOTU><![CDATA[kontrahent]]></PLATNOSC_TYP_PODMIOTU>" + vbCrLf
+                    Dok_str += "            <PLATNOSC_PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT>" + vbCrLf
+                    Dok_str += "            <PLATNOSC_PODMIOT_ID><![CDATA[" + vat.PODMIOT + "]]></PLATNOSC_PODMIOT_ID>" + vbCrLf
+                    Dok_str += "            <PLATNOSC_PODMIOT_NIP><![CDATA[" + vat.PODMIOT_NIP + "]]></PLATNOSC_PODMIOT_NIP>" + vbCrLf
+                    Dok_str += "         </PLATNOSC>" + vbCrLf
+                    Dok_str += "      </PLATNOSCI>" + vbCrLf
+                    Dok_str += "      <ATRYBUTY/>" + vbCrLf
+                    Dok_str += "    </REJESTR_ZAKUPU_VAT>" + vbCrLf
+                    dok += Dok_str
+                End If
+
+            Next
+
+            dok += "  </REJESTRY_ZAKUPU_VAT>" + vbCrLf
+
+
+            ' The cash report and settlements are written only when at least one cash entry was built.
+            ' Purchases never add entries, so a file with purchases only never has these sections.
+            If Not (zapisy.Trim = "") Then
+                ' The same "KASA" string serves as report id, account, account id and the last part of
+                ' the report number.
+                Dim kb As String = "KASA"
+                ' raport kb
+                dok += "<RAPORTY_KB>" + vbCrLf
+                dok += "    <WERSJA>2.00</WERSJA>" + vbCrLf
+                dok += "    <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
+                dok += "    <RAPORT_KB>" + vbCrLf
+
+                dok += "      <ID_ZRODLA><![CDATA[" + kb + "]]></ID_ZRODLA>" + vbCrLf
+                dok += "      <RACHUNEK><![CDATA[" + kb + "]]></RACHUNEK>" + vbCrLf
+                dok += "      <RACHUNEK_ID><![CDATA[" + kb + "]]></RACHUNEK_ID>" + vbCrLf
+                dok += "      <DATA_OTWARCIA><![CDATA[" + data_od + "]]></DATA_OTWARCIA>" + vbCrLf
+                dok += "      <DATA_ZAMKNIECIA><![CDATA[" + data_do + "]]></DATA_ZAMKNIECIA>" + vbCrLf
+                dok += "      <SYMBOL_DOKUMENTU><![CDATA[RKB]]></SYMBOL_DOKUMENTU>" + vbCrLf
+                dok += "      <SYMBOL_DOKUMENTU_ID><![CDATA[" + Guid.NewGuid.ToString + "]]></SYMBOL_DOKUMENTU_ID>" + vbCrLf
+                ' The cash report number comes from data_od. An opening day of 5 March gives
+                ' RKB/0305/<year>/KASA, and the same "0305" becomes NUMERATOR_NUMER_NR.
+                dok += "      <NUMER><![CDATA[" + "RKB/" + Format(CDate(data_od), "MMdd") + "/" + Format(CDate(data_od), "yyyy") + "/" + kb + "]]></NUMER>" + vbCrLf
+                dok += "      <NUMERATOR_NUMER_NR>" + Format(CDate(data_od), "MMdd") + "</NUMERATOR_NUMER_NR>" + vbCrLf
+                dok += "      <NUMER_OBCY><![CDATA[]]></NUMER_OBCY>" + vbCrLf
+                dok += "      <ZAPISY_KB>" + vbCrLf
+                dok += zapisy
+
+
+                dok += "      </ZAPISY_KB>" + vbCrLf
+
+                dok += "    </RAPORT_KB>" + vbCrLf
+                dok += "  </RAPORTY_KB>" + vbCrLf
+
+                dok += "<ROZLICZENIA>" + vbCrLf
+                dok += "  <WERSJA>2.00</WERSJA>" + vbCrLf
+                dok += "  <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
+                dok += rozlicz
+                dok += "</ROZLICZENIA>" + vbCrLf
+
+
             End If
 
-        Next
+            dok += "</ROOT>" + vbCrLf
+            ' Zapisywanie XML
 
-        dok += "  </REJESTRY_ZAKUPU_VAT>" + vbCrLf
+            oo()
+            Dim SaveFileDialog3 As System.Windows.Forms.SaveFileDialog
+            SaveFileDialog3 = New System.Windows.Forms.SaveFileDialog
+            SaveFileDialog3.Filter = "Plik XML|*.xml"
+            SaveFileDialog3.FileName = "*.xml"
+            ' The document is built in memory. When the dialog is cancelled, nothing is written and
+            ' the built text is lost.
+            If SaveFileDialog3.ShowDialog() = DialogResult.OK Then
+                ' Encoding.UTF8 writes a byte order mark, and the False argument overwrites any
+                ' existing file.
+                Using writer As TextWriter = New StreamWriter(SaveFileDialog3.FileName.ToString, False, System.Text.Encoding.UTF8)
+                    writer.Write(dok)
+                    writer.Flush()
+                End Using
+            End If
 
+            oo()
 
-        ' The cash report and settlements are written only when at least one cash entry was built.
-        ' Purchases never add entries, so a file with purchases only never has these sections.
-        If Not (zapisy.Trim = "") Then
-            ' The same "KASA" string serves as report id, account, account id and the last part of
-            ' the report number.
-            Dim kb As String = "KASA"
-            ' raport kb
-            dok += "<RAPORTY_KB>" + vbCrLf
-            dok += "    <WERSJA>2.00</WERSJA>" + vbCrLf
-            dok += "    <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
-            dok += "    <RAPORT_KB>" + vbCrLf
-
-            dok += "      <ID_ZRODLA><![CDATA[" + kb + "]]></ID_ZRODLA>" + vbCrLf
-            dok += "      <RACHUNEK><![CDATA[" + kb + "]]></RACHUNEK>" + vbCrLf
-            dok += "      <RACHUNEK_ID><![CDATA[" + kb + "]]></RACHUNEK_ID>" + vbCrLf
-            dok += "      <DATA_OTWARCIA><![CDATA[" + data_od + "]]></DATA_OTWARCIA>" + vbCrLf
-            dok += "      <DATA_ZAMKNIECIA><![CDATA[" + data_do + "]]></DATA_ZAMKNIECIA>" + vbCrLf
-            dok += "      <SYMBOL_DOKUMENTU><![CDATA[RKB]]></SYMBOL_DOKUMENTU>" + vbCrLf
-            dok += "      <SYMBOL_DOKUMENTU_ID><![CDATA[" + Guid.NewGuid.ToString + "]]></SYMBOL_DOKUMENTU_ID>" + vbCrLf
-            ' The cash report number comes from data_od. An opening day of 5 March gives
-            ' RKB/0305/<year>/KASA, and the same "0305" becomes NUMERATOR_NUMER_NR.
-            dok += "      <NUMER><![CDATA[" + "RKB/" + Format(CDate(data_od), "MMdd") + "/" + Format(CDate(data_od), "yyyy") + "/" + kb + "]]></NUMER>" + vbCrLf
-            dok += "      <NUMERATOR_NUMER_NR>" + Format(CDate(data_od), "MMdd") + "</NUMERATOR_NUMER_NR>" + vbCrLf
-            dok += "      <NUMER_OBCY><![CDATA[]]></NUMER_OBCY>" + vbCrLf
-            dok += "      <ZAPISY_KB>" + vbCrLf
-            dok += zapisy
-
-
-            dok += "      </ZAPISY_KB>" + vbCrLf
-
-            dok += "    </RAPORT_KB>" + vbCrLf
-            dok += "  </RAPORTY_KB>" + vbCrLf
-
-            dok += "<ROZLICZENIA>" + vbCrLf
-            dok += "  <WERSJA>2.00</WERSJA>" + vbCrLf
-            dok += "  <BAZA_DOC_ID>" + JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator bazy docelowej", False).ToString.Trim + "</BAZA_DOC_ID>" + vbCrLf
-            dok += rozlicz
-            dok += "</ROZLICZENIA>" + vbCrLf
-
-
-        End If
-
-        dok += "</ROOT>" + vbCrLf
-        ' Zapisywanie XML
-
-        oo()
-        Dim SaveFileDialog3 As System.Windows.Forms.SaveFileDialog
-        SaveFileDialog3 = New System.Windows.Forms.SaveFileDialog
-        SaveFileDialog3.Filter = "Plik XML|*.xml"
-        SaveFileDialog3.FileName = "*.xml"
-        ' The document is built in memory. When the dialog is cancelled, nothing is written and
-        ' the built text is lost.
-        If SaveFileDialog3.ShowDialog() = DialogResult.OK Then
-            ' Encoding.UTF8 writes a byte order mark, and the False argument overwrites any
-            ' existing file.
-            Dim writer As TextWriter = New StreamWriter(SaveFileDialog3.FileName.ToString, False, System.Text.Encoding.UTF8)
-            writer.Write(dok)
-            writer.Flush()
-            writer.Close()
-        End If
-
-        oo()
-
-        Try
         Catch ex As Exception
             If Not IsNothing(ex.InnerException) Then
                 Form_Status_Dodaj_Opis("#CBłąd generowania zapisu! " + vbCrLf + ex.Message + vbCrLf + ex.InnerException.Message, False, "", False, False)

@@ -1,5 +1,5 @@
 ' Stand-in for the maker's shared library JK_Bibliotekax_4: the base form of the program's forms,
-' with its two status strips and the options control.
+' with its two status strips, its status window and the options control.
 Public Class Form_Pusta
     Inherits Form
 
@@ -36,16 +36,22 @@ Public Class Form_Pusta
         End Using
     End Sub
 
+    Private Okno_Statusu As Form
+    Private Opisy_Statusu As TextBox
+
     ''' <summary>
-    ''' Adds a line to the form's status; Wyczysc starts the status anew.
+    ''' Adds a line to the form's status window, opened on the first line; Wyczysc starts it anew.
+    ''' A leading "#C", the callers' mark of an error line, is not shown.
     ''' </summary>
     Public Sub Form_Status_Dodaj_Opis(Opis As String, Wyczysc As Boolean, Plik As String, Pogrubienie As Boolean, Do_Logu As Boolean)
-        If Wyczysc OrElse TSL_Status.Text = "" Then
-            TSL_Status.Text = Opis
-        Else
-            TSL_Status.Text += vbCrLf + Opis
+        If IsNothing(Okno_Statusu) OrElse Okno_Statusu.IsDisposed Then
+            Opisy_Statusu = New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Vertical, .Dock = DockStyle.Fill}
+            Okno_Statusu = New Form With {.Text = "Status", .ClientSize = New Size(420, 160), .ShowInTaskbar = False}
+            Okno_Statusu.Controls.Add(Opisy_Statusu)
+            Okno_Statusu.Show(Me)
         End If
-        TSL_Status.Visible = True
+        If Wyczysc Then Opisy_Statusu.Clear()
+        Opisy_Statusu.AppendText(If(Opis.StartsWith("#C"), Opis.Substring(2), Opis) + vbCrLf)
     End Sub
 End Class
 

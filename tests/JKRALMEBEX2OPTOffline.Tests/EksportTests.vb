@@ -116,4 +116,17 @@ Public Class EksportTests
                                   Sprzedaz("FS/2", "BETA", "555-000-11-22", "2026-11-11", "przelew", "20", "4.60")}, {}))
         Assert.Equal({"Polna", "Polna"}, Elementy(Dok, "REJESTR_SPRZEDAZY_VAT").Select(Function(r) Teksty(r, "ULICA").Single))
     End Sub
+
+    <Fact>
+    Public Sub Eksport_SaleOfContractorNotInFile_ShowsTheErrorInTheStatusWindow()
+        NaWatkuUI(Sub()
+                      Dim Okno = Otworz()
+                      Wczytaj(Okno, Zapisz_Plik(Plik({Sprzedaz("FS/1", "GAMMA", "1112223344", "2026-11-10", "przelew", "10", "2.30")}, {}).ToString))
+                      Odpowiedz_Komunikat()
+                      Okno.Button_Zapisz.PerformClick()
+                      Dim Status = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Text = "Status")
+                      Assert.StartsWith("Błąd generowania zapisu!", Wszystkie(Status).OfType(Of TextBox).Single.Text)
+                      Assert.False(Okno.Button_Zapisz.Enabled)
+                  End Sub)
+    End Sub
 End Class
