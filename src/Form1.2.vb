@@ -97,7 +97,7 @@ Partial Public Class Form1
                     Dim _IDR As Integer = DGV_Kontrahenci.Rows.Add(1)
 
                     ' Each contractor needs at least one address, because ADRESY(0) is read;
-                    ' otherwise the exception reaches the Catch below and this grid stays hidden.
+                    ' otherwise the exception reaches the Catch below.
                     DGV_Kontrahenci.Rows.Item(_IDR).Cells("DGV_Kontrahenci_Kod").Value = JK_Kontrahenci.Kontrahenci(j).AKRONIM & Chr(13) & JK_Kontrahenci.Kontrahenci(j).ADRESY(0).NIP &
                                                          ""
                     DGV_Kontrahenci.Rows.Item(_IDR).Cells("DGV_Kontrahenci_Nazwa").Value = JK_Kontrahenci.Kontrahenci(j).ADRESY(0).NAZWA1
@@ -150,6 +150,9 @@ Partial Public Class Form1
 
         Catch ex As Exception
             JK_Progres_Ukryj(JK_Progres)
+            DGV_Kontrahenci.Visible = True
+            DGV_Dokumenty.ResumeLayout()
+            DGV_Dokumenty.Visible = True
             JK_Komunikat(_Tlo.OknoDialogowe,
                                      _Ikona.Error,
                                      "Błąd odczytu pliku XML",
