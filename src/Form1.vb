@@ -875,8 +875,6 @@ Public Class Form1
                                                         For Each A As XmlElement In al
                                                             If A.Name.ToUpper = "ADRES".ToUpper Then
                                                                 For Each a_e As XmlElement In A
-                                                                    Dim tekstAdresu = a_e.InnerText
-                                                                    Dim nazwaAdresu = a_e.Name
                                                                     Select Case a_e.Name.ToUpper
                                                                         Case "KOD_POCZTOWY".ToUpper
                                                                             adres.KOD_POCZTOWY = If(a_e.InnerText.Trim, "")
@@ -915,8 +913,6 @@ Public Class Form1
 
 
                                                     Case Else
-                                                        Dim tekstKontrahenta = al.InnerText
-                                                        Dim nazwa = al.Name
                                                         oo()
                                                 End Select
                                             Next
@@ -961,7 +957,6 @@ Public Class Form1
                                             ' exported with them.
                                             rejestr.Czy_Sprzedaz = True
                                             For Each al As XmlElement In element
-                                                Dim wartosc = If(al.InnerText.Trim, "")
                                                 oo()
                                                 ' Empty elements are skipped in receipt registers.
                                                 ' An empty WALUTA therefore never gets the PLN
@@ -1004,8 +999,8 @@ Public Class Form1
                                                             ' not, the first receipt register stops the whole
                                                             ' read with False. Registers already added before
                                                             ' that point stay in JK_Rejestry.
-                                                            Dim test = JK_Kontrahenci.OddajKontrahenta_AKRONIM(rejestr.PODMIOT)
-                                                            If IsNothing(test.AKRONIM) Then
+                                                            Dim kontrahent = JK_Kontrahenci.OddajKontrahenta_AKRONIM(rejestr.PODMIOT)
+                                                            If IsNothing(kontrahent.AKRONIM) Then
                                                                 JK_Komunikat(_Tlo_System, _Ikona_Błąd, "", "|Brak kontrahenta: " + rejestr.PODMIOT + "|TRANSAKCJA: " + rejestr.NUMER + "||Może jest już założony inny kontrahent o takim samym numerze NIP w programie źródłowym.||Przerywam wczytywanie danych!", "", _Button_Ikona_OK, "", _Button_Ikona_Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona_Brak, Nothing)
                                                                 Grupa_RALMEBEX_Handel_SA = False
                                                                 Exit Function
@@ -1052,7 +1047,6 @@ Public Class Form1
 
                                                                     Dim POZYCJA As New _PozycjaVAT
                                                                     For Each A As XmlElement In PozycjaVAT
-                                                                        Dim wartoscPozycji = A.InnerText.Trim
 
                                                                         ' Each field has its own Try, so an amount that
                                                                         ' cannot be parsed leaves that field at its default
@@ -1126,7 +1120,6 @@ Public Class Form1
                                 Case "REJESTRY_SPRZEDAZY".ToUpper, "REJESTRY_SPRZEDAZY_VAT".ToUpper
 
                                     For Each element As XmlElement In e
-                                        Dim nazwaElementu = element.Name.ToUpper
                                         ' Both the short REJESTR tag and the full
                                         ' REJESTR_SPRZEDAZY_VAT tag are accepted as a sales
                                         ' document.
@@ -1135,8 +1128,6 @@ Public Class Form1
                                             Dim rejestr As New _RejestrVAT
                                             rejestr.Czy_Sprzedaz = True
                                             For Each al As XmlElement In element
-                                                Dim wartosc = If(al.InnerText.Trim, "")
-                                                Dim nazwa = al.Name
                                                 oo()
                                                 Select Case al.Name.ToUpper
                                                     Case "SYMBOL_REJESTRU".ToUpper, "REJESTR".ToUpper
@@ -1199,8 +1190,6 @@ Public Class Form1
                                                                 Dim pozycja As New _PozycjaVAT
                                                                 ' poniżej ustawienie wartości pozycji vat
                                                                 For Each a_e As XmlElement In PozycjaVAT
-                                                                    Dim wartoscPozycji = a_e.InnerText.Trim
-                                                                    Dim nazwaPozycji = a_e.Name
 
                                                                     Try
 
@@ -1245,8 +1234,6 @@ Public Class Form1
                                                         Next
 
                                                     Case Else
-                                                        Dim wartoscInna = al.InnerText.Trim
-                                                        Dim nazwaInna = al.Name
                                                         oo()
                                                 End Select
                                                 Application.DoEvents()
@@ -1362,8 +1349,6 @@ Public Class Form1
                                                                         Case "CZY_VAT_ODWROCONY".ToUpper
                                                                             pozycja.CZY_VAT_ODWROCONY = CStr(If(a_e.InnerText.Trim, "").Replace(".", ","))
                                                                         Case Else
-                                                                            Dim nazwaPola = a_e.Name.ToUpper
-                                                                            Dim tekstPola = a_e.InnerText
                                                                             oo()
                                                                     End Select
                                                                 Next
@@ -1372,8 +1357,6 @@ Public Class Form1
                                                         Next
 
                                                     Case Else
-                                                        Dim nazwaInna = al.Name.ToUpper
-                                                        Dim tekstInny = al.InnerText
                                                         oo()
                                                 End Select
                                                 Application.DoEvents()
@@ -1387,15 +1370,12 @@ Public Class Form1
                                                 oo()
                                             End If
                                         Else
-                                            Dim nazwaElementu = element.Name.ToUpper
-                                            Dim tekstElementu = element.InnerText
                                             oo()
                                         End If
                                         oo()
                                         Application.DoEvents()
                                     Next
                                 Case Else
-                                    Dim nazwaSekcji = e.Name.ToUpper
                                     oo()
                             End Select
                             Application.DoEvents()
