@@ -352,14 +352,14 @@ Public Class Form1
                     ' The amount is written as the absolute value of net plus VAT, and the sign is
                     ' carried by KIERUNEK. A correction of -100 net and -23 VAT gives 123 with
                     ' KIERUNEK rozchód.
-                    Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
+                    Dok_str += "            <KWOTA_PLAT>" + Math.Abs(vat.SumaNettoSYS + vat.SumaVATSYS).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
                     If Not If(vat.WALUTA, "") = "" Then
                         Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(vat.WALUTA.Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
                     End If
                     Dok_str += "            <KURS_WALUTY_PLAT><![CDATA[" + "NBP" + "]]></KURS_WALUTY_PLAT>" + vbCrLf
                     Dok_str += "            <NOTOWANIE_WALUTY_ILE_PLAT>1</NOTOWANIE_WALUTY_ILE_PLAT>" + vbCrLf
                     Dok_str += "            <NOTOWANIE_WALUTY_ZA_ILE_PLAT>1</NOTOWANIE_WALUTY_ZA_ILE_PLAT>" + vbCrLf
-                    Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
+                    Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(vat.SumaNettoSYS + vat.SumaVATSYS).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
                     ' For sales, a correction is an outflow and anything else an inflow. Purchases at
                     ' the payment section use the opposite rule.
                     Dok_str += "            <KIERUNEK>" + IIf(If(vat.KOREKTA, "").Trim <> "", "rozchód", "przychód") + "</KIERUNEK>" + vbCrLf
@@ -380,7 +380,6 @@ Public Class Form1
                     Dok_str += "            <PLAT_ELIXIR_O3><![CDATA[" + "]]></PLAT_ELIXIR_O3>" + vbCrLf
                     Dok_str += "            <PLAT_ELIXIR_O4><![CDATA[" + "]]></PLAT_ELIXIR_O4>" + vbCrLf
                     Dok_str += "         </PLATNOSC>" + vbCrLf
-                    Dim opis As _RejestrVAT = vat
                     ' Only sales documents whose payment form equals the configured Forma_Platnosci
                     ' exactly get a cash entry and a settlement. Forms read from REJESTRY_PAR are
                     ' uppercased at reading, but the setting is only trimmed, so for receipts the
@@ -389,30 +388,30 @@ Public Class Form1
 
 
                         zapisy += "        <ZAPIS_KB>" + vbCrLf
-                        zapisy += "          <ID_ZRODLA_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></ID_ZRODLA_ZAPISU>" + vbCrLf
+                        zapisy += "          <ID_ZRODLA_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(vat.DATA_WYSTAWIENIA, "yyyy") + "]]></ID_ZRODLA_ZAPISU>" + vbCrLf
                         zapisy += "          <SYMBOL_DOKUMENTU_ZAPISU><![CDATA[" + "RVS" + "]]></SYMBOL_DOKUMENTU_ZAPISU>" + vbCrLf
-                        zapisy += "          <DATA_DOK><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOK>" + vbCrLf
-                        zapisy += "          <NUMER_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_ZAPISU>" + vbCrLf
+                        zapisy += "          <DATA_DOK><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOK>" + vbCrLf
+                        zapisy += "          <NUMER_ZAPISU><![CDATA[" + "RVS/" + CStr(numeratornr) + "/" + Format(vat.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_ZAPISU>" + vbCrLf
                         zapisy += "          <NUMERATOR_NUMER_NR_ZAPISU>" + CStr(numeratornr) + "</NUMERATOR_NUMER_NR_ZAPISU>" + vbCrLf
-                        zapisy += "          <NUMER_OBCY_ZAPISU><![CDATA[" + opis.NUMER + "]]></NUMER_OBCY_ZAPISU>" + vbCrLf
+                        zapisy += "          <NUMER_OBCY_ZAPISU><![CDATA[" + vat.NUMER + "]]></NUMER_OBCY_ZAPISU>" + vbCrLf
                         zapisy += "          <LP>" + CStr(numeratornr) + "</LP>" + vbCrLf
                         ' The cash entry type is the substituted payment form from the settings, not
                         ' the form read from the file.
                         zapisy += "          <TYP>" + Forma_Platnosci_Ustalona + "</TYP>" + vbCrLf
-                        zapisy += "          <KWOTA>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA>" + vbCrLf
-                        zapisy += "          <WALUTA><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA>" + vbCrLf
-                        zapisy += "          <WALUTA_DOK><![CDATA[" + IIf(If(opis.WALUTA, "").Trim = "PLN", "", opis.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
+                        zapisy += "          <KWOTA>" + Math.Abs(vat.SumaNettoSYS + vat.SumaVATSYS).ToString.Replace(",", ".") + "</KWOTA>" + vbCrLf
+                        zapisy += "          <WALUTA><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA>" + vbCrLf
+                        zapisy += "          <WALUTA_DOK><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_DOK>" + vbCrLf
                         zapisy += "          <KURS_WALUTY><![CDATA[" + "NBP" + "]]></KURS_WALUTY>" + vbCrLf
                         zapisy += "          <NOTOWANIE_WALUTY_ILE>1</NOTOWANIE_WALUTY_ILE>" + vbCrLf
                         zapisy += "          <NOTOWANIE_WALUTY_ZA_ILE>1</NOTOWANIE_WALUTY_ZA_ILE>" + vbCrLf
-                        zapisy += "          <DATA_KURSU><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
-                        zapisy += "          <KWOTA_PLN>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN>" + vbCrLf
+                        zapisy += "          <DATA_KURSU><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_KURSU>" + vbCrLf
+                        zapisy += "          <KWOTA_PLN>" + Math.Abs(vat.SumaNettoSYS + vat.SumaVATSYS).ToString.Replace(",", ".") + "</KWOTA_PLN>" + vbCrLf
                         zapisy += "          <KIERUNEK>" + "przychód" + "</KIERUNEK>" + vbCrLf
                         zapisy += "          <PODLEGA_ROZLICZENIU>" + "tak" + "</PODLEGA_ROZLICZENIU>" + vbCrLf
                         zapisy += "          <JEST_WYNAGRODZENIEM>" + "Nie" + "</JEST_WYNAGRODZENIEM>" + vbCrLf
                         zapisy += "          <TYP_PODMIOTU><![CDATA[kontrahent]]></TYP_PODMIOTU>" + vbCrLf
-                        zapisy += "          <PODMIOT><![CDATA[" + opis.PODMIOT + "]]></PODMIOT>" + vbCrLf
-                        zapisy += "          <PODMIOT_ID><![CDATA[" + opis.PODMIOT + "]]></PODMIOT_ID>" + vbCrLf
+                        zapisy += "          <PODMIOT><![CDATA[" + vat.PODMIOT + "]]></PODMIOT>" + vbCrLf
+                        zapisy += "          <PODMIOT_ID><![CDATA[" + vat.PODMIOT + "]]></PODMIOT_ID>" + vbCrLf
                         zapisy += "          <OPIS><![CDATA[" + vat.OPIS + "]]></OPIS>" + vbCrLf
 
                         zapisy += "          <SPLIT_PAYMENT>" + "Nie" + "</SPLIT_PAYMENT>" + vbCrLf
@@ -426,17 +425,17 @@ Public Class Form1
                         ' Every settlement gets a fresh GUID as its source id. Running the export
                         ' twice therefore gives different ids for the same data.
                         rozlicz += "    <ID_ZRODLA>" + "<![CDATA[" + Guid.NewGuid.ToString + "]]></ID_ZRODLA>"
-                        rozlicz += "    <NUMER_LEWEGO_DOKUMENTU>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_LEWEGO_DOKUMENTU>"
-                        rozlicz += "    <ROWID_LEWEGO>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(opis.DATA_WYSTAWIENIA, "yyyy") + "]]></ROWID_LEWEGO>"
+                        rozlicz += "    <NUMER_LEWEGO_DOKUMENTU>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(vat.DATA_WYSTAWIENIA, "yyyy") + "]]></NUMER_LEWEGO_DOKUMENTU>"
+                        rozlicz += "    <ROWID_LEWEGO>" + "<![CDATA[RVS/" + CStr(numeratornr) + "/" + Format(vat.DATA_WYSTAWIENIA, "yyyy") + "]]></ROWID_LEWEGO>"
                         ' The right-hand document is identified as PODMIOT_NUMER, the same string as
                         ' the sales document's ID_ZRODLA and ID_ZRODLA_PLAT. Changing the format in
                         ' one place and not the others breaks the settlement link.
                         rozlicz += "    <NUMER_PRAWEGO_DOKUMENTU>" + "<![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></NUMER_PRAWEGO_DOKUMENTU>"
                         rozlicz += "    <ROWID_PRAWEGO>" + "<![CDATA[" + vat.PODMIOT + "_" + vat.NUMER + "]]></ROWID_PRAWEGO>"
-                        rozlicz += "    <DATA_DOKUMENTU><![CDATA[" + Format(opis.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOKUMENTU>"
+                        rozlicz += "    <DATA_DOKUMENTU><![CDATA[" + Format(vat.DATA_WYSTAWIENIA, "yyyy-MM-dd") + "]]></DATA_DOKUMENTU>"
                         rozlicz += "    <TYP_LEWEGO_DOKUMENTU>" + "zapis" + "</TYP_LEWEGO_DOKUMENTU>"
                         rozlicz += "    <TYP_PRAWEGO_DOKUMENTU>" + "zdarzenie" + "</TYP_PRAWEGO_DOKUMENTU>"
-                        rozlicz += "    <KWOTA>" + Math.Abs(CDbl(opis.SumaNettoSYS + opis.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA>"
+                        rozlicz += "    <KWOTA>" + Math.Abs(vat.SumaNettoSYS + vat.SumaVATSYS).ToString.Replace(",", ".") + "</KWOTA>"
                         rozlicz += "  </ROZLICZENIE>"
 
                     End If
@@ -545,12 +544,12 @@ Public Class Form1
                         ' zero VAT. Their net amount is kept as read.
                         If If(p.CZY_VAT_ODWROCONY, "").Trim.ToUpper = "T" Then
                             VatOdwrocony = True
-                            Pozycja += "            <STAWKA_VAT>" + CStr(0) + "</STAWKA_VAT>" + vbCrLf
+                            Pozycja += "            <STAWKA_VAT>0</STAWKA_VAT>" + vbCrLf
                             Pozycja += "            <STATUS_VAT>" + "nie podlega" + "</STATUS_VAT>" + vbCrLf
                             Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
-                            Pozycja += "            <VAT>" + CStr(0) + "</VAT>" + vbCrLf
+                            Pozycja += "            <VAT>0</VAT>" + vbCrLf
                             Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
-                            Pozycja += "            <VAT_SYS>" + CStr(0) + "</VAT_SYS>" + vbCrLf
+                            Pozycja += "            <VAT_SYS>0</VAT_SYS>" + vbCrLf
                             Pozycja += "            <RODZAJ_ZAKUPU>" + "Towary" + "</RODZAJ_ZAKUPU>" + vbCrLf
                         Else
                             Pozycja += "            <STAWKA_VAT>" + CStr(p.STAWKA_VAT) + "</STAWKA_VAT>" + vbCrLf
@@ -573,15 +572,15 @@ Public Class Form1
                     Dok_str += "            <TERMIN_PLAT><![CDATA[" + Format(vat.TERMIN, "yyyy-MM-dd") + "]]></TERMIN_PLAT>" + vbCrLf
                     Dok_str += "            <FORMA_PLATNOSCI_PLAT><![CDATA[" + vat.FORMA_PLATNOSCI + "]]></FORMA_PLATNOSCI_PLAT>" + vbCrLf
                     If VatOdwrocony Then
-                        Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
+                        Dok_str += "            <KWOTA_PLAT>" + Math.Abs(vat.SumaNettoSYS).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
                     Else
-                        Dok_str += "            <KWOTA_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
+                        Dok_str += "            <KWOTA_PLAT>" + Math.Abs(vat.SumaNettoSYS + vat.SumaVATSYS).ToString.Replace(",", ".") + "</KWOTA_PLAT>" + vbCrLf
                     End If
                     Dok_str += "      <WALUTA_PLAT><![CDATA[" + IIf(If(vat.WALUTA, "").Trim = "PLN", "", vat.WALUTA) + "]]></WALUTA_PLAT>" + vbCrLf
                     If VatOdwrocony Then
-                        Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
+                        Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(vat.SumaNettoSYS).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
                     Else
-                        Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(CDbl(vat.SumaNettoSYS + vat.SumaVATSYS)).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
+                        Dok_str += "            <KWOTA_PLN_PLAT>" + Math.Abs(vat.SumaNettoSYS + vat.SumaVATSYS).ToString.Replace(",", ".") + "</KWOTA_PLN_PLAT>" + vbCrLf
                     End If
 
                     ' For purchases, a document without a correction number is an outflow and a
@@ -651,16 +650,16 @@ Public Class Form1
             ' Zapisywanie XML
 
             oo()
-            Dim SaveFileDialog3 As System.Windows.Forms.SaveFileDialog
-            SaveFileDialog3 = New System.Windows.Forms.SaveFileDialog
-            SaveFileDialog3.Filter = "Plik XML|*.xml"
-            SaveFileDialog3.FileName = "*.xml"
+            Dim saveFile As SaveFileDialog
+            saveFile = New SaveFileDialog
+            saveFile.Filter = "Plik XML|*.xml"
+            saveFile.FileName = "*.xml"
             ' The document is built in memory. When the dialog is cancelled, nothing is written and
             ' the built text is lost.
-            If SaveFileDialog3.ShowDialog() = DialogResult.OK Then
+            If saveFile.ShowDialog() = DialogResult.OK Then
                 ' Encoding.UTF8 writes a byte order mark, and the False argument overwrites any
                 ' existing file.
-                Using writer As TextWriter = New StreamWriter(SaveFileDialog3.FileName.ToString, False, System.Text.Encoding.UTF8)
+                Using writer As TextWriter = New StreamWriter(saveFile.FileName, False, System.Text.Encoding.UTF8)
                     writer.Write(dok)
                     writer.Flush()
                 End Using
@@ -1389,12 +1388,12 @@ Public Class Form1
                 If Not IsNothing(JK_Kontrahenci.Kontrahenci) Then
                     TEKST += "liczba kontrahentów: " + CStr(JK_Kontrahenci.Kontrahenci.Length) + vbCrLf
                 Else
-                    TEKST += "liczba kontrahentów: " + CStr(0) + vbCrLf
+                    TEKST += "liczba kontrahentów: 0" + vbCrLf
                 End If
                 If Not IsNothing(JK_Rejestry.RejestryVAT) Then
                     TEKST += "liczba dokumentów: " + CStr(JK_Rejestry.RejestryVAT.Length)
                 Else
-                    TEKST += "liczba dokumentów: " + CStr(0)
+                    TEKST += "liczba dokumentów: 0"
                 End If
 
                 Button_Zapisz.Text = TEKST
