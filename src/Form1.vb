@@ -686,7 +686,7 @@ Public Class Form1
         Button_Zapisz.Enabled = False
         ' A byte order mark in the file still takes precedence over this encoding, because this
         ' StreamReader overload detects one.
-        Dim encoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(&HFDE9)
+        Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
         Dim Filter As String = "Plik XML|*.xml"
         Dim FileName As String = "*.xml"
         Dim Stream As System.IO.StreamReader
