@@ -850,7 +850,7 @@ Public Class Form1
                                                     Case "NAZWA_PELNA_2".ToUpper
                                                         adres.NAZWA2 = Mid(If(al.InnerText.Trim, ""), 51, 100)
                                                     Case "NIP".ToUpper
-                                                        adres.NIP = If(al.InnerText.Trim, "").ToString.Trim.Replace("-", "").Replace(" ", "")
+                                                        adres.NIP = If(al.InnerText.Trim, "").Replace("-", "").Replace(" ", "")
                                                         If adres.NIP = "1111111111" Then
                                                             oo()
                                                         End If
@@ -897,7 +897,7 @@ Public Class Form1
                                                                         Case "NAZWA2".ToUpper
                                                                             adres.NAZWA2 = Mid(If(a_e.InnerText.Trim, ""), 51, 100)
                                                                         Case "NIP".ToUpper
-                                                                            adres.NIP = If(a_e.InnerText.Trim, "").ToString.Trim.Replace("-", "").Replace(" ", "")
+                                                                            adres.NIP = If(a_e.InnerText.Trim, "").Replace("-", "").Replace(" ", "")
                                                                         Case "DODATKOWE".ToUpper
                                                                             adres.DODATKOWE = If(a_e.InnerText.Trim, "")
                                                                         Case "REGON".ToUpper
@@ -1070,7 +1070,7 @@ Public Class Form1
                                                                                     POZYCJA.VAT_SYS = CDbl(If(A.InnerText.Trim, "").Replace(".", ","))
                                                                                     POZYCJA.VAT_SYS2 = CDbl(If(A.InnerText.Trim, "").Replace(".", ","))
                                                                                 Case "CZY_VAT_ODWROCONY".ToUpper
-                                                                                    POZYCJA.CZY_VAT_ODWROCONY = CStr(If(A.InnerText.Trim, "").Replace(".", ","))
+                                                                                    POZYCJA.CZY_VAT_ODWROCONY = If(A.InnerText.Trim, "").Replace(".", ",")
 
                                                                             End Select
                                                                         Catch ex As Exception
@@ -1213,7 +1213,7 @@ Public Class Form1
                                                                             Case "NETTO_SYS".ToUpper
                                                                                 pozycja.NETTO_SYS = CDbl(If(a_e.InnerText.Trim, "").Replace(".", ","))
                                                                             Case "CZY_VAT_ODWROCONY".ToUpper
-                                                                                pozycja.CZY_VAT_ODWROCONY = CStr(If(a_e.InnerText.Trim, "").Replace(".", ","))
+                                                                                pozycja.CZY_VAT_ODWROCONY = If(a_e.InnerText.Trim, "").Replace(".", ",")
                                                                             Case Else
                                                                                 oo()
                                                                         End Select
@@ -1346,7 +1346,7 @@ Public Class Form1
                                                                             pozycja.VAT_SYS = CDbl(If(a_e.InnerText.Trim, "").Replace(".", ","))
                                                                             pozycja.VAT_SYS2 = CDbl(If(a_e.InnerText.Trim, "").Replace(".", ","))
                                                                         Case "CZY_VAT_ODWROCONY".ToUpper
-                                                                            pozycja.CZY_VAT_ODWROCONY = CStr(If(a_e.InnerText.Trim, "").Replace(".", ","))
+                                                                            pozycja.CZY_VAT_ODWROCONY = If(a_e.InnerText.Trim, "").Replace(".", ",")
                                                                         Case Else
                                                                             oo()
                                                                     End Select
