@@ -265,7 +265,7 @@ Module Module1
                     RejestryVAT(RejestryVAT.Length - 1) = RejestrVAT
 
                 Else
-                    Dim Instnieje As Boolean = False
+                    Dim Istnieje As Boolean = False
                     For Each el In RejestryVAT
                         ' An entry counts as a duplicate only when NUMER, REJESTR and SumaNettoSYS
                         ' all match. The sums are compared as exact Doubles, so 100.1 and
@@ -275,13 +275,13 @@ Module Module1
                         ' set both hold 0 and are treated as duplicates. VB string "=" treats
                         ' Nothing and "" as equal.
                         If el.NUMER = RejestrVAT.NUMER And el.REJESTR = RejestrVAT.REJESTR And el.SumaNettoSYS = RejestrVAT.SumaNettoSYS Then
-                            Instnieje = True
+                            Istnieje = True
                             Exit For
                         End If
                     Next
                     ' If a duplicate is found, the incoming entry is dropped and the stored one is
                     ' left as it was.
-                    If Instnieje = False Then
+                    If Istnieje = False Then
                         ReDim Preserve RejestryVAT(RejestryVAT.Length)
                         RejestryVAT(RejestryVAT.Length - 1) = RejestrVAT
 
@@ -370,7 +370,7 @@ Module Module1
         End Sub
         Public Sub DodajKontrahentaJakGoNieMa_NIP(ByVal Kontrahent As _KONTRAHENT, ByVal Nip As String)
             Try
-                Dim Zaiztnieje As Boolean = False
+                Dim Istnieje As Boolean = False
                 If Not IsNothing(Kontrahenci) Then
                     For Each el In Kontrahenci
                         If Not IsNothing(el.ADRESY) Then
@@ -381,13 +381,13 @@ Module Module1
                             ' OddajKontrahenta_NIP searches every address, so it can find a
                             ' contractor by a NIP that this check would not have caught.
                             If el.ADRESY(0).NIP = Nip Then
-                                Zaiztnieje = True
+                                Istnieje = True
                                 Exit For
                             End If
                         End If
                     Next
                 End If
-                If Zaiztnieje = False Then
+                If Istnieje = False Then
                     If IsNothing(Kontrahenci) Then
 
                         ReDim Preserve Kontrahenci(0)
@@ -403,7 +403,7 @@ Module Module1
         End Sub
         Public Sub DodajKontrahentaJakGoNieMa_AKRONIM(ByVal Kontrahent As _KONTRAHENT, ByVal Akronim As String)
             Try
-                Dim Zaiztnieje As Boolean = False
+                Dim Istnieje As Boolean = False
 
                 If Not IsNothing(Kontrahenci) Then
                     For Each el In Kontrahenci
@@ -413,14 +413,14 @@ Module Module1
                         ' the incoming contractor is dropped and the one already in the list is
                         ' kept.
                         If el.AKRONIM = Akronim Then
-                            Zaiztnieje = True
+                            Istnieje = True
                             Exit For
                         End If
 
                     Next
                 End If
 
-                If Zaiztnieje = False Then
+                If Istnieje = False Then
                     If IsNothing(Kontrahenci) Then
 
                         ReDim Preserve Kontrahenci(0)
