@@ -332,10 +332,9 @@ Public Class Form1
                         ' a dot, so commas are replaced. 1234,5 becomes "1234.5".
                         Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
                         Pozycja += "            <VAT>" + p.VAT.ToString.Replace(",", ".") + "</VAT>" + vbCrLf
-                        ' NETTO is written in place of NETTO_SYS when NETTO_SYS compares equal to an
-                        ' empty string.
-                        Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
-                        Pozycja += "            <VAT_SYS>" + IIf(p.VAT_SYS <> vbNullString, p.VAT_SYS.ToString.Replace(",", "."), p.VAT.ToString.Replace(",", ".")) + "</VAT_SYS>" + vbCrLf
+                        ' NETTO is written in place of NETTO_SYS when NETTO_SYS is 0.
+                        Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> 0, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
+                        Pozycja += "            <VAT_SYS>" + IIf(p.VAT_SYS <> 0, p.VAT_SYS.ToString.Replace(",", "."), p.VAT.ToString.Replace(",", ".")) + "</VAT_SYS>" + vbCrLf
                         Pozycja += "            <RODZAJ_SPRZEDAZY>" + "Towary" + "</RODZAJ_SPRZEDAZY>" + vbCrLf
                         Pozycja += "         </POZYCJA>" + vbCrLf
                         Dok_str += Pozycja
@@ -548,7 +547,7 @@ Public Class Form1
                             Pozycja += "            <STATUS_VAT>" + "nie podlega" + "</STATUS_VAT>" + vbCrLf
                             Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
                             Pozycja += "            <VAT>0</VAT>" + vbCrLf
-                            Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
+                            Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> 0, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
                             Pozycja += "            <VAT_SYS>0</VAT_SYS>" + vbCrLf
                             Pozycja += "            <RODZAJ_ZAKUPU>" + "Towary" + "</RODZAJ_ZAKUPU>" + vbCrLf
                         Else
@@ -556,8 +555,8 @@ Public Class Form1
                             Pozycja += "            <STATUS_VAT>" + "opodatkowana" + "</STATUS_VAT>" + vbCrLf
                             Pozycja += "            <NETTO>" + p.NETTO.ToString.Replace(",", ".") + "</NETTO>" + vbCrLf
                             Pozycja += "            <VAT>" + p.VAT.ToString.Replace(",", ".") + "</VAT>" + vbCrLf
-                            Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> vbNullString, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
-                            Pozycja += "            <VAT_SYS>" + IIf(p.VAT_SYS <> vbNullString, p.VAT_SYS.ToString.Replace(",", "."), p.VAT.ToString.Replace(",", ".")) + "</VAT_SYS>" + vbCrLf
+                            Pozycja += "            <NETTO_SYS>" + IIf(p.NETTO_SYS <> 0, p.NETTO_SYS.ToString.Replace(",", "."), p.NETTO.ToString.Replace(",", ".")) + "</NETTO_SYS>" + vbCrLf
+                            Pozycja += "            <VAT_SYS>" + IIf(p.VAT_SYS <> 0, p.VAT_SYS.ToString.Replace(",", "."), p.VAT.ToString.Replace(",", ".")) + "</VAT_SYS>" + vbCrLf
                             Pozycja += "            <RODZAJ_ZAKUPU>" + "Towary" + "</RODZAJ_ZAKUPU>" + vbCrLf
                         End If
                         Pozycja += "         </POZYCJA>" + vbCrLf
