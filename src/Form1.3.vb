@@ -478,19 +478,19 @@ Partial Public Class Form1
                     ' The purchase address comes only from the akronim lookup, and every field is
                     ' written even when empty. The NIP fields here use rejestr.NIP, while PLATNIK_NIP
                     ' uses PODMIOT_NIP.
-                    Dim Adres_kontrahena As _KONTRAHENT = JK_Kontrahenci.OddajKontrahenta_AKRONIM(rejestr.PODMIOT)
+                    Dim Adres_kontrahenta As _KONTRAHENT = JK_Kontrahenci.OddajKontrahenta_AKRONIM(rejestr.PODMIOT)
                     Plik_Rejestr += "       <PODMIOT_NIP><![CDATA[" & rejestr.NIP & "]]></PODMIOT_NIP>" & vbNewLine
-                    Plik_Rejestr += "       <NAZWA1><![CDATA[" & Adres_kontrahena.ADRESY(0).NAZWA1 & "]]></NAZWA1>" & vbNewLine
-                    Plik_Rejestr += "       <NAZWA2><![CDATA[" & Adres_kontrahena.ADRESY(0).NAZWA2 & "]]></NAZWA2>" & vbNewLine
-                    Plik_Rejestr += "       <NAZWA3><![CDATA[" & Adres_kontrahena.ADRESY(0).NAZWA3 & "]]></NAZWA3>" & vbNewLine
+                    Plik_Rejestr += "       <NAZWA1><![CDATA[" & Adres_kontrahenta.ADRESY(0).NAZWA1 & "]]></NAZWA1>" & vbNewLine
+                    Plik_Rejestr += "       <NAZWA2><![CDATA[" & Adres_kontrahenta.ADRESY(0).NAZWA2 & "]]></NAZWA2>" & vbNewLine
+                    Plik_Rejestr += "       <NAZWA3><![CDATA[" & Adres_kontrahenta.ADRESY(0).NAZWA3 & "]]></NAZWA3>" & vbNewLine
                     Plik_Rejestr += "       <NIP><![CDATA[" & rejestr.NIP & "]]></NIP>" & vbNewLine
-                    Plik_Rejestr += "       <KRAJ><![CDATA[" & Adres_kontrahena.ADRESY(0).KRAJ & "]]></KRAJ>" & vbNewLine
-                    Plik_Rejestr += "       <ULICA><![CDATA[" & Adres_kontrahena.ADRESY(0).ULICA & "]]></ULICA>" & vbNewLine
-                    Plik_Rejestr += "       <NR_DOMU><![CDATA[" & Adres_kontrahena.ADRESY(0).NR_DOMU & "]]></NR_DOMU>" & vbNewLine
-                    Plik_Rejestr += "       <NR_LOKALU><![CDATA[" & Adres_kontrahena.ADRESY(0).NR_LOKALU & "]]></NR_LOKALU>" & vbNewLine
-                    Plik_Rejestr += "       <MIASTO><![CDATA[" & Adres_kontrahena.ADRESY(0).MIASTO & "]]></MIASTO>" & vbNewLine
-                    Plik_Rejestr += "       <KOD_POCZTOWY><![CDATA[" & Adres_kontrahena.ADRESY(0).KOD_POCZTOWY & "]]></KOD_POCZTOWY>" & vbNewLine
-                    Plik_Rejestr += "       <DODATKOWE><![CDATA[" & Adres_kontrahena.ADRESY(0).DODATKOWE & "]]></DODATKOWE>" & vbNewLine
+                    Plik_Rejestr += "       <KRAJ><![CDATA[" & Adres_kontrahenta.ADRESY(0).KRAJ & "]]></KRAJ>" & vbNewLine
+                    Plik_Rejestr += "       <ULICA><![CDATA[" & Adres_kontrahenta.ADRESY(0).ULICA & "]]></ULICA>" & vbNewLine
+                    Plik_Rejestr += "       <NR_DOMU><![CDATA[" & Adres_kontrahenta.ADRESY(0).NR_DOMU & "]]></NR_DOMU>" & vbNewLine
+                    Plik_Rejestr += "       <NR_LOKALU><![CDATA[" & Adres_kontrahenta.ADRESY(0).NR_LOKALU & "]]></NR_LOKALU>" & vbNewLine
+                    Plik_Rejestr += "       <MIASTO><![CDATA[" & Adres_kontrahenta.ADRESY(0).MIASTO & "]]></MIASTO>" & vbNewLine
+                    Plik_Rejestr += "       <KOD_POCZTOWY><![CDATA[" & Adres_kontrahenta.ADRESY(0).KOD_POCZTOWY & "]]></KOD_POCZTOWY>" & vbNewLine
+                    Plik_Rejestr += "       <DODATKOWE><![CDATA[" & Adres_kontrahenta.ADRESY(0).DODATKOWE & "]]></DODATKOWE>" & vbNewLine
                     Plik_Rejestr += "       <TYP_PLATNIKA><![CDATA[kontrahent]]></TYP_PLATNIKA>" & vbNewLine
                     Plik_Rejestr += "       <PLATNIK><![CDATA[" & rejestr.PODMIOT & "]]></PLATNIK>" & vbNewLine
                     Plik_Rejestr += "       <PLATNIK_NIP><![CDATA[" & rejestr.PODMIOT_NIP & "]]></PLATNIK_NIP>" & vbNewLine
@@ -635,7 +635,7 @@ Partial Public Class Form1
             If saveFile.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 ' False overwrites an existing file. If the dialog is cancelled, the built XML is
                 ' dropped and nothing is written.
-                Using objWriter As New System.IO.StreamWriter(saveFile.FileName.ToString(), False, System.Text.Encoding.UTF8)
+                Using objWriter As New System.IO.StreamWriter(saveFile.FileName, False, System.Text.Encoding.UTF8)
                     objWriter.Write(Plik)
                     objWriter.Flush()
                 End Using
