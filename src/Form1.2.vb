@@ -56,8 +56,7 @@ Partial Public Class Form1
         Button_Zapisz.Enabled = False
 
 
-        ' Code page 65001 is UTF-8.
-        Dim UTF8 As Text.Encoding = Text.Encoding.GetEncoding(65001)
+        Dim UTF8 As Text.Encoding = Text.Encoding.UTF8
         OpenFileDialog1.Filter = "Plik XML|*.xml"
         OpenFileDialog1.FileName = "*.xml"
         OpenFileDialog1.ShowDialog()
